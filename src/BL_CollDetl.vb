@@ -1,10 +1,10 @@
 Imports System
 Imports System.Data
 Imports System.Math
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBSFRW
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_Loans
+Imports WELNONOFRW
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports TTDevEnvironment
 
 

@@ -8,9 +8,9 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic
 
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONO.DAL_Loans
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
 
 'UPGRADE_NOTE: Class was upgraded to CLS. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
 Public Class BL_DefaultersLst

@@ -17,9 +17,9 @@ Imports System.Data
 Imports Microsoft.VisualBasic.DateAndTime
 Imports Microsoft.VisualBasic.Compatibility
 Imports TTDataAccess.FRW
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONO.DAL_Loans
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
 ''' <summary>
 ''' Validation for the demand header screen (LON_tDemandHdr), plus a lookup of charge ids for a
 ''' product.

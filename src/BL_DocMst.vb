@@ -5,10 +5,10 @@ REM ****************************************************
 REM   29/SEP/2011 Age upgradation
 REM ****************************************************
 Imports Microsoft.VisualBasic
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.DAL_Loans
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONO.WELNONOGEN
 REM DocumentMast class is Doctype Module BL Layer
 REM **************************************************
 Public Class BL_DocMst
@@ -34,7 +34,7 @@ Public Class BL_DocMst
 
     REM Object created for class CLSXMLMESSAGE
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objbnksysgen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objbnksysgen As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Dim objthedll As New FRW.TTDeveloper.StrManip
 
 	'Variable for passing an error message

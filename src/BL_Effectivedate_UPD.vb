@@ -1,9 +1,9 @@
 REM ****************************************************
 REM   04/MAR/2009 Effective date validation
 REM ****************************************************
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONO.DAL_Loans
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
 ''' <summary>
 ''' Business-layer checks for the effective-date screen. Each function parses the screen XML into
 ''' dsOM and returns the three-slot StrRet array, whose slot 0 carries the status the caller reads.
@@ -35,7 +35,7 @@ Public Class BL_Effectivedate_UPD
     Dim objthedll As New FRW.TTDeveloper.StrManip
 
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
 	Dim strerrmsg As String
 	Dim strLang As String
 	Dim StrMsgParam As String

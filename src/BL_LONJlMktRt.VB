@@ -4,24 +4,24 @@ Imports System.Data
 
 
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBS.DAL_THEMEPROCBS
+Imports WELNONO.DAL_WELNONO
 
 Imports System.Windows.Forms
 Imports System.Math
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBS.THEMEPROCBSGEN
-Imports THEMEPROCBS.DAL_Loans
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.WELNONOGEN
+Imports WELNONO.DAL_Loans
 
 Public Class BL_LONJlMktRt
 
 
     Dim objttdev As New StrManip
-    Dim ObjTHEMEPROCBS As New clsTHEMEPROCBS
+    Dim ObjTHEMEPROCBS As New clsWELNONO
     Dim objxml As New clsXMLMessage
     Dim objErr As New ErrorHandler
-    Dim objTHEMEPROCBSGEN As New clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New clsWELNONOGEN
     Dim objDAL As New DAL_LONJlMktRt
     Dim P_CnStr As String
     Dim P_strType As String

@@ -3,9 +3,9 @@ Option Explicit On
 Imports System.Windows.Forms
 Imports System.Math
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports System.Data
 
 Public Class BL_LON_SecValue
@@ -23,9 +23,9 @@ Public Class BL_LON_SecValue
     Dim colParam As Collection
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_Loans.DAL_LON_SecValue
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String

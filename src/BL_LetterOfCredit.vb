@@ -1,8 +1,8 @@
 Imports System.Xml.XPath
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBS.DAL_Loans
+Imports WELNONOFRW.FRW
+Imports WELNONO.DAL_Loans
 Imports WELNONO
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.WELNONOGEN
 Imports System.Data
 Imports System.Data.SqlClient
 Imports Microsoft.VisualBasic
@@ -14,12 +14,12 @@ Imports System.Globalization
 ''' text live in instance fields, so one instance must serve one call at a time.
 ''' </summary>
 Public Class BL_LetterOfCredit
-    Dim objUnAuth As New THEMEPROCBSFRW.FRW.TTUnAuthorized.TTUnAuthorized
+    Dim objUnAuth As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
     Dim objDAL As New DAL_LetterOfCredit
     Dim objBLValdn As New clsDALBusnValidation
-    Dim objBSyGen As New clsTHEMEPROCBSGEN
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objBSyGen As New clsWELNONOGEN
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim strScrID, strOprBrID, strScrMVal As String
     Dim strUID, strMnuID, strLogDt, strBusDt, strOPRTN, strErrMsg As String
     Dim SectorCode, strlang As String
@@ -254,18 +254,18 @@ Public Class BL_LetterOfCredit
                                 ' sanction 1-Jan with business date 31-Jul gives 6 and passes.
                                 If DateDiff("m", GDate, GDDate) > 6 Then
                                     strLclRet(0) = "0"
-                                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
+                                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
                                     ' Concatenating a Date turns it into text with the current
                                     ' thread culture, not Cinfo, so the shown format can differ
                                     ' from the input format.
                                     StrMsgParam = StrMsgParam + "|" + ValDate
-                                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
+                                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
                                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V005", "Validation", strret1)
                                 ElseIf DateDiff("d", GDate, GDDate) < 0 Then
                                     strLclRet(0) = "0"
-                                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
+                                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
                                     StrMsgParam = StrMsgParam + "|" + GDDate
-                                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                                 End If
                             End If
@@ -283,15 +283,15 @@ Public Class BL_LetterOfCredit
                 If ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd") <> "" Then
                     strLclRet = objDAL.FnchkDesignation(strUnqID, ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd"))
                     If strLclRet(0) = "0" Then
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EmpDgnCd")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EmpDgnCd")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     End If
 
                     strLclRet = objDAL.FnchkEmpName(strUnqID, strBrID, ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd"), ds.Tables("LON_tInstEnt").Rows(0)("SanctionBy"))
                     If strLclRet(0) = "0" Then
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionBy")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionBy")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     End If
                 End If
@@ -308,9 +308,9 @@ Public Class BL_LetterOfCredit
 
                         If DateDiff("d", GDDate, GDate) < 0 Then
                             strLclRet(0) = "0"
-                            StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
-                            StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "ExpiryDt")
-                            strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V006", strlang, "MSG"))
+                            StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
+                            StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "ExpiryDt")
+                            strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V006", strlang, "MSG"))
                             strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V006", "Validation", strret1)
                         End If
                     Else
@@ -329,9 +329,9 @@ Public Class BL_LetterOfCredit
                     GDDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("OpeningDt"), Cinfo)
                     If DateDiff("d", GDDate, GDate) < 0 Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "ExpiryDt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V006", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "ExpiryDt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V006", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V006", "Validation", strret1)
                     End If
                 End If
@@ -340,11 +340,11 @@ Public Class BL_LetterOfCredit
                 GDDate = Convert.ToDateTime(strBusDt, Cinfo)
                 If DateDiff("d", GDate, GDDate) < 0 Then
                     strLclRet(0) = "0"
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
                     ' "Current Date" is literal text, not a caption or resource, so it is not
                     ' translated.
                     StrMsgParam = StrMsgParam + "|" + "Current Date"
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                 End If
 
@@ -356,9 +356,9 @@ Public Class BL_LetterOfCredit
                     GDDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt"), Cinfo)
                     If DateDiff("d", GDDate, GDate) < 0 Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
@@ -373,9 +373,9 @@ Public Class BL_LetterOfCredit
 
                         If DateDiff("d", GDDate, GDate) > 0 Then
                             strLclRet(0) = "0"
-                            StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "RepayStDt")
-                            StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
-                            strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
+                            StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "RepayStDt")
+                            StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
+                            strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
                             strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V005", "Validation", strret1)
                         End If
 
@@ -394,9 +394,9 @@ Public Class BL_LetterOfCredit
                     ' The opening date must not fall before the deposit date.
                     If DateDiff("d", GDDate, GDate) < 0 Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "OpeningDt")
                         StrMsgParam = StrMsgParam + "|" + "Deposit Date"
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V005", "Validation", strret1)
                     End If
                 End If
@@ -409,9 +409,9 @@ Public Class BL_LetterOfCredit
                         GDDate = Convert.ToDateTime(StrDepDate, Cinfo)
                         If DateDiff("d", GDDate, GDate) < 0 Then
                             strLclRet(0) = "0"
-                            StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
+                            StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
                             StrMsgParam = StrMsgParam + "|" + "Date of Deposit"
-                            strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
+                            strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V005", strlang, "MSG"))
                             strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V005", "Validation", strret1)
                         End If
                     End If
@@ -425,9 +425,9 @@ Public Class BL_LetterOfCredit
                 GDDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt"), Cinfo)
                 If DateDiff("d", GDDate, GDate) < 0 Then
                     strLclRet(0) = "0"
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
-                    StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "ValueDt")
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionDt")
+                    StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "ValueDt")
+                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                 End If
             End If
@@ -438,18 +438,18 @@ Public Class BL_LetterOfCredit
                 If ds.Tables("LON_tInstEnt").Rows(0)("LnAmt") <> "" Then
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("LnAmt")) > CDbl(ds.Tables("LON_tInstEnt").Rows(0)("TotEligibleAmt")) Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "TotEligibleAmt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "TotEligibleAmt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
                 If ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt") <> "" Then
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt")) > CDbl(ds.Tables("LON_tInstEnt").Rows(0)("TotEligibleAmt")) Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionAmt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "TotEligibleAmt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionAmt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "TotEligibleAmt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
@@ -461,18 +461,18 @@ Public Class BL_LetterOfCredit
                 If ds.Tables("LON_tInstEnt").Rows(0)("LnAmt") <> "" Then
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("LnAmt")) > CDbl(ds.Tables("LON_tInstEnt").Rows(0)("TotEligibleAmt")) Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EligibleAmt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EligibleAmt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
                 If ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt") <> "" Then
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt")) > CDbl(ds.Tables("LON_tInstEnt").Rows(0)("TotEligibleAmt")) Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionAmt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EligibleAmt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionAmt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EligibleAmt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
@@ -485,9 +485,9 @@ Public Class BL_LetterOfCredit
                     ' InvalidCastException.
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt")) < CDbl(ds.Tables("LON_tInstEnt").Rows(0)("LnAmt")) Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionAmt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionAmt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
@@ -498,9 +498,9 @@ Public Class BL_LetterOfCredit
                     ' For DL and CCR, the applied amount must also cover the loan amount.
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("AppliedAmt")) < CDbl(ds.Tables("LON_tInstEnt").Rows(0)("LnAmt")) Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
-                        StrMsgParam = StrMsgParam + "|" + THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "AppliedAmt")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")
+                        StrMsgParam = StrMsgParam + "|" + WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "AppliedAmt")
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If
@@ -520,9 +520,9 @@ Public Class BL_LetterOfCredit
                 ' are written at the end.
                 strRet = objDAL.FnCheckSector(strUnqID, SectorCode)
                 If strRet(0) = "0" Then
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     strLclRet(1) = strErrMsg
                     strLclRet(0) = "0"
@@ -535,9 +535,9 @@ Public Class BL_LetterOfCredit
                 strCusBrID = ds.Tables("LON_tInstEnt").Rows(0)("CusBrID")
                 strRet = objDAL.FnCheckCusBrID(strUnqID, strCusBrID)
                 If strRet(0) = "0" Then
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     strLclRet(1) = strErrMsg
                     strLclRet(0) = "0"
@@ -553,9 +553,9 @@ Public Class BL_LetterOfCredit
                     strAppRegNo = ds.Tables("LON_tInstEnt").Rows(0)("AppRegNo")
                     strRet = objDAL.FnCheckAppRegNo(strUnqID, strBrID, strPrdID, strAppRegNo)
                     If strRet(0) = "0" Then
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                         strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                         strLclRet(1) = strErrMsg
                         strLclRet(0) = "0"
@@ -571,9 +571,9 @@ Public Class BL_LetterOfCredit
                 strAlterAcctID = ds.Tables("LON_tInstEnt").Rows(0)("AlterAcctID")
                 strRet = objDAL.FnCheckAlterAcctID(strUnqID, strBrID, strPrdID, strAlterAcctID)
                 If strRet(0) = "0" Then
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     strLclRet(1) = strErrMsg
                     strLclRet(0) = "0"
@@ -589,9 +589,9 @@ Public Class BL_LetterOfCredit
                 ' empty.
                 strRet = objDAL.FnCheckCusID(strUnqID, strCusBrID, strCusID)
                 If strRet(0) = "0" Then
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     strLclRet(1) = strErrMsg
                     strLclRet(0) = "0"
@@ -615,17 +615,17 @@ Public Class BL_LetterOfCredit
                 If ds.Tables("LON_tInstEnt").Rows(0)("IntVariance") = "Lsthan" Then
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("IntVarRate")) > dblIntVarTmp Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
                         StrMsgParam = StrMsgParam + "|" + dsDivVal.Tables(0).Rows(0)("MinIntSpread")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 ElseIf ds.Tables("LON_tInstEnt").Rows(0)("IntVariance") = "Grthan" Then
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("IntVarRate")) > dblIntVarTemp Then
                         strLclRet(0) = "0"
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
                         StrMsgParam = StrMsgParam + "|" + dsDivVal.Tables(0).Rows(0)("MaxIntSpread")
-                        strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
+                        strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V007", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 End If

@@ -1,9 +1,9 @@
 Imports System.Data
 Imports TTDataAccess
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBS.THEMEPROCBSGEN
-Imports THEMEPROCBSFRW
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONO.DAL_Loans
+Imports WELNONO.WELNONOGEN
+Imports WELNONOFRW
+Imports WELNONOFRW.FRW
 
 ''' <summary>
 ''' Checks the letter-of-credit entry record for branch, product and account. It returns a status
@@ -18,9 +18,9 @@ Public Class BL_Letterofcreditentry
     Dim ColnEntVar() As Collection
     Dim ObjDALComm As New DAL_SAMCommon()
     Dim objDAL As New WELNONO.DAL_Loans.DAL_Letterofcreditentry()
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objbnksysgen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN()
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip()
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objbnksysgen As New WELNONO.WELNONOGEN.clsWELNONOGEN()
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
     Dim strerrmsg As String
     Dim StrMsgParam As String
     Dim strerrmsg1 As String

@@ -1,8 +1,8 @@
 Imports System.Data
 Imports TTDataAccess
-Imports THEMEPROCBSFRW
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBS.DAL_Loans
+Imports WELNONOFRW
+Imports WELNONOFRW.FRW
+Imports WELNONO.DAL_Loans
 
 ''' <summary>
 ''' Checks the loan application registration record: customer, branch, product, application number
@@ -14,7 +14,7 @@ Public Class BL_LnApplnReg
     Dim dsOM As DataSet
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_Loans.DAL_LnApplnReg()
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim strerrmsg As String
     Private _ScrXmlSchema As String
     Dim intretval As Integer
@@ -22,7 +22,7 @@ Public Class BL_LnApplnReg
     Dim cusid As String
     Dim prid As String
     Dim brid As String
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip()
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
     Dim retval As String
     Dim StrMsgParam As String
     Dim strerrmsg1 As String

@@ -3,9 +3,9 @@ Imports System.Web.UI.WebControls
 Imports System.Data
 Imports System.Globalization
 Imports System.Web
-Imports THEMEPROCBSFRW
-Imports THEMEPROCBS.DAL_Loans
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW
+Imports WELNONO.DAL_Loans
+Imports WELNONOFRW.FRW.TTXMLMessage
 
 ''' <summary>
 ''' Holds per-call state in class fields (status arrays, parsed dataset, screen and operation tags),
@@ -16,7 +16,7 @@ Public Class BL_LoanSarfaesi
     Dim objUnAuth As New FRW.TTUnAuthorized.TTUnAuthorized
     Dim objDAL As New DAL_Loans.DAL_LoanSarfaesi
     Dim objBLValdn As New clsDALBusnValidation
-    Dim objBSyGen As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objBSyGen As New WELNONOGEN.clsWELNONOGEN
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
     Dim objTDll As New FRW.TTDeveloper.StrManip
 

@@ -1,7 +1,7 @@
 Imports TTDataAccess
-Imports THEMEPROCBS.DAL_LOANS
+Imports WELNONO.DAL_LOANS
 Imports System.Data
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 
 ''' <summary>
 ''' Validator for the loan cheque print screen. FnRecValdtn parses the message but checks no
@@ -22,9 +22,9 @@ Public Class BL_LoanChqPrint
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_LOANS.DAL_LoanChqPrint()
     Dim objDAL1 As New WELNONO.DAL_LOANS.DAL_LoanChqPrint()
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip()
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN()
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN()
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String

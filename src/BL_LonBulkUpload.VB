@@ -2,9 +2,9 @@ Imports System.Windows.Forms
 Imports System.Math
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONO
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
 
 Public Class BL_LonBulkUpload
     Dim objDAL As New WELNONO.DAL_Loans.DAL_LonBulkUpload
@@ -14,7 +14,7 @@ Public Class BL_LonBulkUpload
     Dim dsOM As DataSet
     Dim colParam As Collection
     Dim ColnEntVar() As Collection
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim strerrmsg As String
     Dim _ScrXmlSchema As String
     Dim _ScrXmlCaption As String
@@ -27,14 +27,14 @@ Public Class BL_LonBulkUpload
     Dim StrMsgParam As String
     Dim strerrmsg1 As String
     Dim strMnuId As String
-    Dim objxml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objxml As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim strcrtdby As String
     Dim strcrtddt As String
     Dim strlang As String
     Dim mode As String
     Dim objdb As New TTDataAccess.FRW.TTDataAccess.DataAccess
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objbnksysgen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objbnksysgen As New WELNONO.WELNONOGEN.clsWELNONOGEN
 
 
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()

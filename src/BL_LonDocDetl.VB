@@ -3,9 +3,9 @@ Option Strict Off
 Imports System.Windows.Forms
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONO
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports System.Globalization
 Imports System.Math
 Public Class BL_LonDocDetl
@@ -32,10 +32,10 @@ Public Class BL_LonDocDetl
 
     Dim objDAL As New WELNONO.DAL_Loans.DAL_LonDocDetl
     Dim objBusVldn As New clsDALBusnValidation
-    Dim objBSyGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objBSyGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Dim objBLVldn As New clsDALBusnValidation
-    Dim objTTDepr As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim Cinfo As New System.Globalization.CultureInfo("hi-IN", True)
 
 

@@ -3,9 +3,9 @@ Imports System.Windows.Forms
 Imports System.Math
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONO
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports System.Globalization
 
 Public Class BL_ManualLoanDemand
@@ -21,7 +21,7 @@ Public Class BL_ManualLoanDemand
     Dim colParam As Collection
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_Loans.DAL_ManualLoanDemand
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim strerrmsg As String
     Dim _ScrXmlSchema As String
     Dim _ScrXmlCaption As String
@@ -45,8 +45,8 @@ Public Class BL_ManualLoanDemand
     Dim BlnResult As Boolean
 
     Dim objdb As New TTDataAccess.FRW.TTDataAccess.DataAccess
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objBSyGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objBSyGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Dim ObjDALComm As New DAL_SAMCommon
 
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()

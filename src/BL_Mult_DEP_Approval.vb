@@ -3,12 +3,12 @@ Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports System.DBNull
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBS.DAL_Loans.DAL_Mult_DEP_Approval
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_Loans.DAL_Mult_DEP_Approval
 Imports WELNONO.BL_Loans.BL_Mult_DEP_Approval
 Imports DAL_SAMCommon
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.WELNONOGEN
 
 Public Class BL_Mult_DEP_Approval
     Dim IntResult As Integer
@@ -28,7 +28,7 @@ Public Class BL_Mult_DEP_Approval
     Dim objDAL1 As New WELNONO.DAL_Loans.DAL_Mult_DEP_Approval
     Dim objthedll As New StrManip
     Dim objXMLMsg As New clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String

@@ -4,9 +4,9 @@ Imports System.Data.OleDb
 Imports System.DBNull
 Imports TTDataAccess.FRW.TTDataAccess
 Imports TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBS.DAL_Loans.DAL_NachAccStatus
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_Loans.DAL_NachAccStatus
 
 Public Class BL_NachAccStatus
     Dim IntResult As Integer
@@ -38,7 +38,7 @@ Public Class BL_NachAccStatus
     Dim objDAL As New WELNONO.DAL_Loans.DAL_NachAccStatus
 
     Dim ObjDALComm As New DAL_SAMCommon
-    Dim objBSGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objBSGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
 
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String, ByVal struserrole As String) As String()
         Try

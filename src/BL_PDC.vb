@@ -3,12 +3,12 @@ Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports System.DBNull
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBS.DAL_Loans.DAL_PDC
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_Loans.DAL_PDC
 Imports WELNONO.BL_Loans.BL_PDC
 Imports DAL_SAMCommon
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.WELNONOGEN
 
 Public Class BL_PDC
     Dim IntResult As Integer
@@ -27,7 +27,7 @@ Public Class BL_PDC
     Dim objDAL As New WELNONO.DAL_Loans.DAL_PDC
     Dim objthedll As New StrManip
     Dim objXMLMsg As New clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String

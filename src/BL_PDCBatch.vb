@@ -1,13 +1,13 @@
 Imports System.Data
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports Microsoft.VisualBasic.Strings
 Imports System.Security.Cryptography
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTDeveloper
 Imports System.Data.SqlClient
 Imports System.Math
-Imports THEMEPROCBS.THEMEPROCBS
-Imports THEMEPROCBS.THEMEPROCBSGEN
-Imports THEMEPROCBS.DAL_Loans
+Imports WELNONO.DAL_WELNONO
+Imports WELNONO.WELNONOGEN
+Imports WELNONO.DAL_Loans
 
 ''' <summary>
 ''' Validates the first SAM_tPDC row of a batch message. Index 0 of the result holds the status code
@@ -32,7 +32,7 @@ Public Class BL_PDCBatch
     Dim objDAL As New DAL_PDC
     Dim objthedll As New StrManip
     Dim objXMLMsg As New clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New clsWELNONOGEN
 
     Dim strerrmsg As String '** String Used for Storing the Error Message
     Dim strLang As String

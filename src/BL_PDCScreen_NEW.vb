@@ -1,5 +1,5 @@
 Imports Microsoft.VisualBasic.Collection
-Imports THEMEPROCBS.DAL_Loans
+Imports WELNONO.DAL_Loans
 Public Class BL_PDCScreen_NEW
     '-----------------------------------------------------------------------
     '------------------- variables used for this class ---------------------
@@ -26,9 +26,9 @@ Public Class BL_PDCScreen_NEW
     Dim colParam As Collection
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_Loans.DAL_PDCScreen_NEW
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
 
     Dim strerrmsg As String
     Dim strLang As String
@@ -67,9 +67,9 @@ Public Class BL_PDCScreen_NEW
                 strcolumn = "BrID"
                 Dim Isvalidbrid As Boolean = objDALSAMCommon.FnIsValidBrId(strunqid, Brid, strCntrlBnkID, strMnuId)
                 If Not Isvalidbrid Then
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcolumn)
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcolumn)
                     strerrmsg1 = objthedll.FNReadResource("V025", strLngCode, "MSG")
-                    Dim strassgmsgparam As String = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    Dim strassgmsgparam As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strassgmsgparam, "")
                     StrLclRet(1) = strerrmsg
                     StrRet(1) = strerrmsg
@@ -90,9 +90,9 @@ Public Class BL_PDCScreen_NEW
                 retval = objDAL.FnPrdIDchk(strunqid, prdid)
                 If retval <> "-1" Then
 
-                    StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tPDC", "PrdID") 'getting the caption 
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tPDC", "PrdID") 'getting the caption 
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
-                    Dim strassgmsgparam As String = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    Dim strassgmsgparam As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strassgmsgparam, "")
 
                     StrLclRet(1) = strerrmsg
@@ -115,10 +115,10 @@ Public Class BL_PDCScreen_NEW
                     retval = objDAL.FnAcctIDchk(strunqid, Brid, prdid, acctid)
                     If retval <> "-1" Then
 
-                        StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tPDC", "AcctID") 'getting the caption 
+                        StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tPDC", "AcctID") 'getting the caption 
 
                         strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
-                        Dim strassgmsgparam As String = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                        Dim strassgmsgparam As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strassgmsgparam, "")
                         StrLclRet(1) = strerrmsg
                         StrLclRet(0) = "0"

@@ -18,9 +18,9 @@ Public Class BL_PREMETCALC
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_LOANS.DAL_LoanChqPrint
     Dim objDAL1 As New WELNONO.DAL_LOANS.DAL_LoanChqPrint
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
 
     Dim strerrmsg As String
     Dim strLang As String

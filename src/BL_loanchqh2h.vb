@@ -1,7 +1,7 @@
 Imports TTDataAccess
-Imports THEMEPROCBS.DAL_LOANS
+Imports WELNONO.DAL_LOANS
 Imports System.Data
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 
 
 ''' <summary>
@@ -24,9 +24,9 @@ Public Class BL_LoanChqH2H
     Dim ColnEntVar() As Collection
     Dim objDAL As New WELNONO.DAL_LOANS.DAL_LoanChqH2H()
     Dim objDAL1 As New WELNONO.DAL_LOANS.DAL_LoanChqH2H()
-    Dim objthedll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip()
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN()
+    Dim objthedll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN()
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String

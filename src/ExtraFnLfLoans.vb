@@ -1,6 +1,6 @@
-Imports THEMEPROCBSFRW
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBS.DAL_Loans
+Imports WELNONOFRW
+Imports WELNONOFRW.FRW
+Imports WELNONO.DAL_Loans
 
 ''' <summary>
 ''' Business checks for a record from the SAM_tERT table. StrRet, strretval, strerrmsg and StrLclRet
@@ -26,7 +26,7 @@ Public Class BL_LON_ERT
     Dim objDAL As New DAL_LON_ERT
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String
@@ -213,7 +213,7 @@ Public Class BL_LON_Insurance
     Dim objDAL As New DAL_LON_Insurance
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String
@@ -316,7 +316,7 @@ Public Class BL_LON_Prdchange
     Dim objDAL As New DAL_LON_Prdchange
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String
@@ -480,7 +480,7 @@ Public Class BL_LON_Provision
     Dim objDAL As New DAL_LON_Provision
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String
@@ -610,7 +610,7 @@ Public Class BL_LON_SecTDS
     Dim objDAL As New DAL_LON_SecTDS
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Dim strerrmsg As String
     Dim strLang As String
     Dim StrMsgParam As String

@@ -1,6 +1,6 @@
 Imports WELNONO.BL_LOANS
 Imports Microsoft.VisualBasic.Collection
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Namespace Global.WELNONO
 ''' <summary>
 ''' Checks the account and the branch, product and account identifiers when a receipt number is
