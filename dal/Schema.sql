@@ -7,3 +7,18 @@ CREATE TABLE LON_tAcctMst (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT 
 -- Records waiting for authorisation (framework stand-in TTUnAuthorized).
 CREATE TABLE FRW_tUnAuth (MnuID TEXT NOT NULL, KeyVal TEXT NOT NULL, OprBrID TEXT NOT NULL, UsrID TEXT);
 CREATE TABLE SAM_tPDC (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, ChqNo TEXT);
+-- Letters of credit, mortgage, SARFAESI and suits
+-- Letters of credit saved against a loan account, and whether each is approved (Y/N).
+CREATE TABLE LON_tLCCreation (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, IsApproved TEXT NOT NULL DEFAULT 'N', PRIMARY KEY (BrID, PrdID, AcctID));
+-- The group of each entry screen (DL, CCR, LOD, JL), which selects its rules.
+CREATE TABLE LON_tScrGroup (ScrID TEXT PRIMARY KEY, GroupID TEXT NOT NULL);
+-- Products that allow an interest deviation (IsIntDev Y/N) and its spread limits.
+CREATE TABLE LON_tPrdIntDev (PrdID TEXT PRIMARY KEY, IsIntDev TEXT NOT NULL, MinIntSpread REAL, MaxIntSpread REAL);
+-- Masters that other screens share (IF NOT EXISTS: another area may create them first).
+CREATE TABLE IF NOT EXISTS LON_tLnApplnReg (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, LANo TEXT NOT NULL);
+CREATE TABLE IF NOT EXISTS SAM_tCustomer (BrID TEXT NOT NULL, CusID TEXT NOT NULL, PRIMARY KEY (BrID, CusID));
+CREATE TABLE IF NOT EXISTS LON_tSectorType (SectorCode TEXT PRIMARY KEY);
+CREATE TABLE IF NOT EXISTS SAM_tDesignation (DgnCd TEXT PRIMARY KEY);
+CREATE TABLE IF NOT EXISTS SAM_tEmployee (BrID TEXT NOT NULL, EmpID TEXT NOT NULL, DgnCd TEXT NOT NULL);
+-- Limit-cancellation (ERT) records, one per account.
+CREATE TABLE IF NOT EXISTS SAM_tERT (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);

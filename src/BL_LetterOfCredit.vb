@@ -108,11 +108,11 @@ Public Class BL_LetterOfCredit
                 strPrdID = ds.Tables("LON_tLCCreation").Rows(0)("PrdID")
                 strAcctID = ds.Tables("LON_tLCCreation").Rows(0)("AcctID")
 
-                strLclRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
-                If strLclRet(0) = "0" Then
+                strRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
+                If strRet(0) = "0" Then
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strlang, "MSG"))
                     strLclRet(1) = strErrMsg
-                    strRet(0) = "0"
+                    strLclRet(0) = "0"
                 End If
             End If
             strRet(0) = strLclRet(0)
@@ -172,11 +172,11 @@ Public Class BL_LetterOfCredit
                     strPrdID = ds.Tables("LON_tInstEnt").Rows(0)("PrdID")
                     strAcctID = ds.Tables("LON_tInstEnt").Rows(0)("AcctID")
 
-                    strLclRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
-                    If strLclRet(0) = "0" Then
+                    strRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
+                    If strRet(0) = "0" Then
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strlang, "MSG"))
                         strLclRet(1) = strErrMsg
-                        strRet(0) = "0"
+                        strLclRet(0) = "0"
                     End If
                 Else
                     ' An empty account ID reports the same V015 message as an account that does
@@ -281,18 +281,20 @@ Public Class BL_LetterOfCredit
             ' with that designation. Either failure adds V002 with that field's caption.
             If dsGroupID.Tables(0).Rows(0)(0) = "DL" Then
                 If ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd") <> "" Then
-                    strLclRet = objDAL.FnchkDesignation(strUnqID, ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd"))
-                    If strLclRet(0) = "0" Then
+                    strRet = objDAL.FnchkDesignation(strUnqID, ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd"))
+                    If strRet(0) = "0" Then
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EmpDgnCd")
                         strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
+                        strLclRet(0) = "0"
                     End If
 
-                    strLclRet = objDAL.FnchkEmpName(strUnqID, strBrID, ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd"), ds.Tables("LON_tInstEnt").Rows(0)("SanctionBy"))
-                    If strLclRet(0) = "0" Then
+                    strRet = objDAL.FnchkEmpName(strUnqID, strBrID, ds.Tables("LON_tInstEnt").Rows(0)("EmpDgnCd"), ds.Tables("LON_tInstEnt").Rows(0)("SanctionBy"))
+                    If strRet(0) = "0" Then
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionBy")
                         strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
+                        strLclRet(0) = "0"
                     End If
                 End If
             End If
