@@ -28,6 +28,13 @@ Namespace WELNONO
             Return FnFirst(objDA.FnGetDataTable("SELECT AcctID FROM LON_tAcctMst WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2", strBrID, strPrdID, strAcctID))
         End Function
 
+        ' colParam holds the key: branch, product, account. Element 0 "-1" when the loan account is
+        ' held under that branch and product, "0" otherwise.
+        Public Function FuncCheckAcctID(ByVal strUnqID As String, ByVal colParam As Collection) As String()
+            Dim strAcctID As String = Fn_SAM_sSelAcctID(strUnqID, colParam(1), colParam(2), colParam(3))
+            Return New String() {If(strAcctID <> "", "-1", "0"), ""}
+        End Function
+
         Private Function FnFirst(ByVal dt As DataTable) As String
             Return If(dt.Rows.Count > 0, CStr(dt.Rows(0)(0)), "")
         End Function
