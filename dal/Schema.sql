@@ -7,3 +7,18 @@ CREATE TABLE LON_tAcctMst (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT 
 -- Records waiting for authorisation (framework stand-in TTUnAuthorized).
 CREATE TABLE FRW_tUnAuth (MnuID TEXT NOT NULL, KeyVal TEXT NOT NULL, OprBrID TEXT NOT NULL, UsrID TEXT);
 CREATE TABLE SAM_tPDC (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, ChqNo TEXT);
+-- Applications, appraisal and documents
+-- In-principal / risk assessment records; other banks and their branches.
+CREATE TABLE BRS_tInstEnt (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, OBnkID TEXT, OBrID TEXT, PRIMARY KEY (BrID, PrdID, AcctID));
+CREATE TABLE SAM_tOBnk (OBnkID TEXT PRIMARY KEY, OBnkName TEXT NOT NULL);
+CREATE TABLE SAM_tOBBranches (OBnkID TEXT NOT NULL, OBrID TEXT NOT NULL, OBrName TEXT NOT NULL, PRIMARY KEY (OBnkID, OBrID));
+-- Customer master (IF NOT EXISTS: other areas may read it too).
+CREATE TABLE IF NOT EXISTS SAM_tCustomer (CusID TEXT PRIMARY KEY, CusName TEXT);
+-- Loan application register and the officers who may sanction.
+CREATE TABLE LON_tLnApplnReg (LANo TEXT PRIMARY KEY, CusID TEXT, BrID TEXT, PrdID TEXT, SanctionBy TEXT);
+CREATE TABLE LON_tSanctAuth (EmpID TEXT PRIMARY KEY, EmpName TEXT);
+-- A customer's defaulted loan accounts.
+CREATE TABLE LON_tDefaultersList (CusID TEXT NOT NULL, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
+-- Document types and sector types; HighLevel is the parent's code.
+CREATE TABLE LON_tDocumentType (DocCode TEXT PRIMARY KEY, DocName TEXT NOT NULL, HighLevel TEXT);
+CREATE TABLE LON_tSectorType (SectorCode TEXT PRIMARY KEY, SectorName TEXT NOT NULL, HighLevel TEXT);

@@ -9,6 +9,7 @@ Option Explicit On
 Imports Microsoft.VisualBasic
 
 Imports WELNONO.DAL_Loans
+Imports WELNONOFRW
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.TTDeveloper
 
@@ -88,8 +89,8 @@ Public Class BL_DefaultersLst
                 isNU = 0
             End If
 
-            ' This assignment replaces all three slots with FnChkCusIDLst's array. The V025 text
-            ' survives only in strerrmsg.
+            ' This assignment replaces all three slots with FnChkCusIDLst's array; the V025 text
+            ' is put back into slot 1 below when the customer check failed.
             StrRet = objDAL.FnChkCusIDLst(strUnqid, Cusid)
             If StrRet(0) = "1" Then
                 IsOutst = "0"
@@ -105,6 +106,7 @@ Public Class BL_DefaultersLst
                 StrRet(0) = "-1"
             Else
                 StrRet(0) = "0"
+                StrRet(1) = strerrmsg
             End If
             Return StrRet
             ' --------------------------------- dependent Field Validation End ----------------------------------------------------------

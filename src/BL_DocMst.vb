@@ -6,6 +6,7 @@ REM   29/SEP/2011 Age upgradation
 REM ****************************************************
 Imports Microsoft.VisualBasic
 Imports WELNONO.DAL_Loans
+Imports WELNONOFRW
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.TTDeveloper
 Imports WELNONO.WELNONOGEN

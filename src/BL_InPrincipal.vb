@@ -68,7 +68,7 @@ Public Class BL_InPrincipal
 
     Public Function FuncInitComp()
         Try
-            objDAL.FuncInitComp()
+            Return objDAL.FuncInitComp()
         Catch
             Throw
         End Try
@@ -121,8 +121,8 @@ Public Class BL_InPrincipal
                     StrFldNm = "AcctID"
                     strAcctID = ds.Tables("BRS_tInstEnt").Rows(0).Item("AcctID")
                     strPrdID = ds.Tables("BRS_tInstEnt").Rows(0).Item("PrdID")
-                    strLclRet = objDAL.FnCheckAcctID(strUnqID, strPrdID, strAcctID)
-                    If strLclRet(0) = "0" Then
+                    If objDAL.FnCheckAcctID(strUnqID, strPrdID, strAcctID)(0) = "0" Then
+                        strLclRet(0) = "0"
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                         strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
                         strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)

@@ -92,7 +92,7 @@ Public Class BL_LonDocDetl
 
             If bVldtn Then
             Else
-                ValRet(0) = "0"
+                RetVal(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTTDepr.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -114,7 +114,7 @@ Public Class BL_LonDocDetl
 
                 strFldDesc = "AcctID"
                 stresourcemsg = objTTDepr.FNReadResource("V025", strLang, "MSG")
-                strMsgParam = objXMLMsg.FnReadCaption(XMLSchema, StrtblNm, strFldDesc)
+                strMsgParam = objXMLMsg.FnReadCaption(XMLCaption, StrtblNm, strFldDesc)
 
                 strmsgvalue = objXMLMsg.FnAssgnMsgParam(strMsgParam, stresourcemsg)
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V025", "VALIDATION", strmsgvalue, "")

@@ -78,7 +78,7 @@ Public Class BL_RiskAssessment
 
     Public Function FuncInitComp() As Object
         Try
-            objDAL.FuncInitComp()
+            Return objDAL.FuncInitComp()
         Catch ex As Exception
             Throw
         Finally
@@ -143,12 +143,9 @@ Public Class BL_RiskAssessment
                     StrFldNm = "AcctID"
                     strAcctID = ds.Tables("BRS_tInstEnt").Rows(0).Item("AcctID")
                     strPrdID = ds.Tables("BRS_tInstEnt").Rows(0).Item("PrdID")
-                    ' This replaces the strLclRet array with the one returned by the DAL, so from
-                    ' here slot 0 holds the account check's status in place of any value set by
-                    ' the branch or product check.
-                    strLclRet = objDAL.FnCheckAcctID(strUnqID, strPrdID, strAcctID)
 
-                    If strLclRet(0) = "0" Then
+                    If objDAL.FnCheckAcctID(strUnqID, strPrdID, strAcctID)(0) = "0" Then
+                        strLclRet(0) = "0"
                         StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                         strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
                         strret1 = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
