@@ -15,10 +15,22 @@ CREATE TABLE LON_tScrGroup (ScrID TEXT PRIMARY KEY, GroupID TEXT NOT NULL);
 -- Products that allow an interest deviation (IsIntDev Y/N) and its spread limits.
 CREATE TABLE LON_tPrdIntDev (PrdID TEXT PRIMARY KEY, IsIntDev TEXT NOT NULL, MinIntSpread REAL, MaxIntSpread REAL);
 -- Masters that other screens share (IF NOT EXISTS: another area may create them first).
-CREATE TABLE IF NOT EXISTS LON_tLnApplnReg (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, LANo TEXT NOT NULL);
-CREATE TABLE IF NOT EXISTS SAM_tCustomer (BrID TEXT NOT NULL, CusID TEXT NOT NULL, PRIMARY KEY (BrID, CusID));
-CREATE TABLE IF NOT EXISTS LON_tSectorType (SectorCode TEXT PRIMARY KEY);
 CREATE TABLE IF NOT EXISTS SAM_tDesignation (DgnCd TEXT PRIMARY KEY);
 CREATE TABLE IF NOT EXISTS SAM_tEmployee (BrID TEXT NOT NULL, EmpID TEXT NOT NULL, DgnCd TEXT NOT NULL);
 -- Limit-cancellation (ERT) records, one per account.
 CREATE TABLE IF NOT EXISTS SAM_tERT (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
+-- Applications, appraisal and documents
+-- In-principal / risk assessment records; other banks and their branches.
+CREATE TABLE BRS_tInstEnt (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, OBnkID TEXT, OBrID TEXT, PRIMARY KEY (BrID, PrdID, AcctID));
+CREATE TABLE SAM_tOBnk (OBnkID TEXT PRIMARY KEY, OBnkName TEXT NOT NULL);
+CREATE TABLE SAM_tOBBranches (OBnkID TEXT NOT NULL, OBrID TEXT NOT NULL, OBrName TEXT NOT NULL, PRIMARY KEY (OBnkID, OBrID));
+-- Customer master; BrID is the customer's home branch.
+CREATE TABLE SAM_tCustomer (CusID TEXT PRIMARY KEY, CusName TEXT, BrID TEXT);
+-- Loan application register and the officers who may sanction.
+CREATE TABLE LON_tLnApplnReg (LANo TEXT PRIMARY KEY, CusID TEXT, BrID TEXT, PrdID TEXT, SanctionBy TEXT);
+CREATE TABLE LON_tSanctAuth (EmpID TEXT PRIMARY KEY, EmpName TEXT);
+-- A customer's defaulted loan accounts.
+CREATE TABLE LON_tDefaultersList (CusID TEXT NOT NULL, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
+-- Document types and sector types; HighLevel is the parent's code.
+CREATE TABLE LON_tDocumentType (DocCode TEXT PRIMARY KEY, DocName TEXT NOT NULL, HighLevel TEXT);
+CREATE TABLE LON_tSectorType (SectorCode TEXT PRIMARY KEY, SectorName TEXT NOT NULL, HighLevel TEXT);

@@ -8,8 +8,8 @@ Public Class LetterMortSuitTests
     ' The masters that a letter of credit's record is checked against; screen S1 is of group DL.
     Private Const LcRows As String = Rows & ";INSERT INTO LON_tScrGroup VALUES ('S1','DL');INSERT INTO LON_tScrGroup VALUES ('SC','CCR');" &
         "INSERT INTO LON_tScrGroup VALUES ('SJ','JL');INSERT INTO LON_tScrGroup VALUES ('SL','LOD');" &
-        "INSERT INTO LON_tPrdIntDev VALUES ('L01','Y',1,2);INSERT INTO LON_tLnApplnReg VALUES ('001','L01','A1');" &
-        "INSERT INTO SAM_tCustomer VALUES ('001','C1');INSERT INTO LON_tSectorType VALUES ('S1');" &
+        "INSERT INTO LON_tPrdIntDev VALUES ('L01','Y',1,2);INSERT INTO LON_tLnApplnReg VALUES ('A1','C1','001','L01','');" &
+        "INSERT INTO SAM_tCustomer VALUES ('C1','One','001');INSERT INTO LON_tSectorType VALUES ('S1','Agriculture','');" &
         "INSERT INTO SAM_tDesignation VALUES ('MGR');INSERT INTO SAM_tEmployee VALUES ('001','E1','MGR')"
 
     ' A message with the given operation, screen, TBLCONTROL row and rows (business date 2026-12-15).

@@ -24,7 +24,7 @@ Public Class PdcTests
         Dim result() As String = Check(blName, "009", "L01", "1001")
         Assert.Equal("0", result(0))
         Assert.Equal("V025,V002", Codes(result))
-        Assert.Contains("The Branch is not a valid branch.", result(1))
+        Assert.Contains("The Branch entered is not valid.", result(1))
     End Sub
 
     <Theory, MemberData(NameOf(Screens))>
