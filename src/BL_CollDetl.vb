@@ -216,6 +216,7 @@ Public Class BL_CollDetl
                     GoTo Here
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objthedll.FNReadResource("V002", strBrwLng, "MSG") + " Security ID", "")
+                    StrRet(0) = "0"
                     StrRet(1) = strerrmsg
                     Return StrRet
                 End If

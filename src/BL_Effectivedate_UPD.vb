@@ -4,6 +4,7 @@ REM ****************************************************
 Imports WELNONO.DAL_Loans
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW
 ''' <summary>
 ''' Business-layer checks for the effective-date screen. Each function parses the screen XML into
 ''' dsOM and returns the three-slot StrRet array, whose slot 0 carries the status the caller reads.
