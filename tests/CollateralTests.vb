@@ -115,7 +115,7 @@ Public Class CollateralTests
         FreshDb(Rows, Masters)
         Dim result() As String = Go("BL_CollDetl", "FnRecValdn", Coll("A"))
         Assert.Equal("-1", result(0))
-        Assert.Contains("<LON_tCollatDetl", result(1))
+        Assert.Single(XDocument.Parse(result(1)).Root.Elements("LON_tCollatDetl"))
     End Sub
 
     <Theory>
