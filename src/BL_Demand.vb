@@ -20,6 +20,7 @@ Imports TTDataAccess.FRW
 Imports WELNONO.DAL_Loans
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW
 ''' <summary>
 ''' Validation for the demand header screen (LON_tDemandHdr), plus a lookup of charge ids for a
 ''' product.
