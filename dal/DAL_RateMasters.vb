@@ -1,25 +1,25 @@
 Namespace WELNONO.DAL_Loans
-    ' A master of codes with a description (StrTable: key column StrKey, description StrDesc).
+    ' A master of codes with a description (StrTable: key column StrKeyCol, description StrDescCol).
     Public MustInherit Class DAL_CodeMaster
         Inherits DAL_SAMCommon
-        Protected ReadOnly StrTable, StrKey, StrDesc As String
+        Protected ReadOnly StrTable, StrKeyCol, StrDescCol As String
 
         Protected Sub New(ByVal strTable As String, ByVal strKey As String, ByVal strDesc As String)
             Me.StrTable = strTable
-            Me.StrKey = strKey
-            Me.StrDesc = strDesc
+            StrKeyCol = strKey
+            StrDescCol = strDesc
         End Sub
 
         ' "1" when the master holds the code, "-1" when it does not.
         Public Function FnKeyfldExist(ByVal strUnqID As String, ByVal strCode As String) As String
-            Return If(FnCount(StrKey, strCode) > 0, "1", "-1")
+            Return If(FnCount(StrKeyCol, strCode) > 0, "1", "-1")
         End Function
 
         ' "1" when another record holds the description: any record for a new one, a second one
         ' on a modification (M, MC), where the record keeps its own; "-1" otherwise.
         Public Function FnChkDesc(ByVal strUnqID As String, ByVal strDesc As String, ByVal strOprtnTag As String) As String
             Dim intOwn As Integer = If(strOprtnTag = "M" Or strOprtnTag = "MC", 1, 0)
-            Return If(FnCount(StrDesc, strDesc) > intOwn, "1", "-1")
+            Return If(FnCount(StrDescCol, strDesc) > intOwn, "1", "-1")
         End Function
 
         Private Function FnCount(ByVal strColumn As String, ByVal strValue As String) As Integer
