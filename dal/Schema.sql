@@ -39,8 +39,6 @@ CREATE TABLE LON_tSectorType (SectorCode TEXT PRIMARY KEY, SectorName TEXT NOT N
 CREATE TABLE LON_tCollatDetl (Coll_ID TEXT PRIMARY KEY, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, SecCode TEXT);
 CREATE TABLE LON_tVehType (VehicleType TEXT PRIMARY KEY, VehDescr TEXT);
 CREATE TABLE LON_tArticle (ArticleCode TEXT PRIMARY KEY, ArticleDescr TEXT);
--- Masters that other screens keep too (advocates, customers): created here only when missing.
-CREATE TABLE IF NOT EXISTS SAM_tAdvDetl (BrID TEXT NOT NULL, AdvID TEXT NOT NULL);
 -- Guarantors and their links to loan accounts.
 CREATE TABLE LON_tGuarDetl (GuarID TEXT PRIMARY KEY, GuarName TEXT);
 CREATE TABLE LON_tGuarAcctLink (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, GuarID TEXT NOT NULL);
@@ -50,3 +48,16 @@ CREATE TABLE LON_tSecValuation (ValuationID TEXT PRIMARY KEY, BrID TEXT NOT NULL
 -- Asset classes with the range of each, and insurance heads (TopLvl: the head it comes under).
 CREATE TABLE LON_tAssetClass (AssetCode TEXT PRIMARY KEY, AssetDesc TEXT NOT NULL, LowBound REAL NOT NULL, UpperBound REAL NOT NULL);
 CREATE TABLE LON_tInsHead (InsCode TEXT PRIMARY KEY, InsCatg TEXT NOT NULL, TopLvl TEXT);
+-- Demands, charges, rates and account status
+CREATE TABLE LON_tDemandHdr (DemandHdrID TEXT NOT NULL, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, BusnDt TEXT);
+-- The charges each product levies.
+CREATE TABLE LON_tPrdCharge (PrdID TEXT NOT NULL, ChargeId TEXT NOT NULL);
+-- The account entry record; the account creation screens may define it too.
+CREATE TABLE IF NOT EXISTS LON_tInstEnt (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, OpeningDt TEXT);
+CREATE TABLE SAM_tChargeEntity (ChargeId TEXT PRIMARY KEY, ChargeName TEXT NOT NULL);
+CREATE TABLE SAM_tSplRateMst (SplRateID TEXT PRIMARY KEY, SplRateName TEXT NOT NULL, HighLevel TEXT);
+CREATE TABLE SAM_tInterestMaster (CODE TEXT PRIMARY KEY, DESCR TEXT NOT NULL, SEQORDER TEXT);
+-- NACH mandates registered for the loan accounts of a branch, and the mandate status records.
+CREATE TABLE LON_tNachMandateReg (BrID TEXT NOT NULL, AcctID TEXT NOT NULL, Uniqueid TEXT NOT NULL);
+CREATE TABLE Lon_tNachmandate (BrID TEXT NOT NULL, PrdID TEXT, AcctID TEXT, Uniqueid TEXT);
+CREATE TABLE SAM_tAdvDetl (BrID TEXT NOT NULL, AdvID TEXT NOT NULL, AdvName TEXT);
