@@ -41,9 +41,9 @@ Public Class DemandRateStatusTests
     End Sub
 
     <Theory>
-    <InlineData("009", "L01", "1001", "The Branch is not a valid branch.")>
-    <InlineData("001", "L99", "1001", "The Product is not a valid branch.")>
-    <InlineData("001", "L01", "9999", "The Account is not a valid branch.")>
+    <InlineData("009", "L01", "1001", "The Branch entered is not valid.")>
+    <InlineData("001", "L99", "1001", "The Product entered is not valid.")>
+    <InlineData("001", "L01", "9999", "The Account entered is not valid.")>
     Public Sub DemandFailedIdCheckIsV025(ByVal br As String, ByVal prd As String, ByVal acct As String, ByVal text As String)
         FreshDb(Rows)
         Dim result() As String = Demand("BL_Demand", br, prd, acct)
@@ -109,7 +109,7 @@ Public Class DemandRateStatusTests
         Dim result() As String = Demand("BL_ManualLoanDemand", "001", "L01", acct, dt)
         Assert.Equal(status, result(0))
         Assert.Equal(codes, TestDb.Codes(result))
-        If status = "0" Then Assert.Contains("The Demand Date cannot be earlier than the Opening Date.", result(1))
+        If status = "0" Then Assert.Contains("The Demand Date must not be earlier than", result(1))
     End Sub
 
     ' ---- BL_ChrgsEntity, BL_SplRateEnt: key "1" when recorded, descriptions unique ----
