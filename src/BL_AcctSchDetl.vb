@@ -2,15 +2,15 @@ Imports System.Math
 Imports System.Data.SqlClient
 Imports System.Collections.ArrayList
 Imports System.Collections.CollectionBase
-Imports System.Collections.IComparer
 Imports System.ApplicationException
 Imports TTDataAccess.DataAccess
 Imports TTDataAccess.DataAccess.DB_Trans
 Imports System.EventArgs
-Imports WELNONOFRW.FRW.TTDeveloper.StrManip
+Imports WELNONOFRW.FRW.TTDeveloper
 Imports System.Data.SqlClient.SqlParameterCollection
 Imports WELNONO.DAL_Loans
 Imports WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage
 
 Public Class BL_AcctSchDetl
 
