@@ -399,15 +399,17 @@ Public Class BL_AcctCreation
             ' empty result throws and is rethrown to the caller.
             If (dsGroupID.Tables(0).Rows(0).Item(0) = "DL") Then
                 If ds.Tables("LON_tInstEnt").Rows(0).Item("EmpDgnCd") <> "" Then
-                    strLclRet = objDAL.FnchkDesignation(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("EmpDgnCd"))
-                    If strLclRet(0) = "0" Then
+                    strRet = objDAL.FnchkDesignation(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("EmpDgnCd"))
+                    If strRet(0) = "0" Then
+                        strLclRet(0) = "0"
                         StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "EmpDgnCd")
                         strret1 = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)
                     End If
 
-                    strLclRet = objDAL.FnchkEmpName(strUnqID, strBrID, ds.Tables("LON_tInstEnt").Rows(0).Item("EmpDgnCd"), ds.Tables("LON_tInstEnt").Rows(0).Item("SanctionBy"))
-                    If strLclRet(0) = "0" Then
+                    strRet = objDAL.FnchkEmpName(strUnqID, strBrID, ds.Tables("LON_tInstEnt").Rows(0).Item("EmpDgnCd"), ds.Tables("LON_tInstEnt").Rows(0).Item("SanctionBy"))
+                    If strRet(0) = "0" Then
+                        strLclRet(0) = "0"
                         StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "SanctionBy")
                         strret1 = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strlang, "MSG"))
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V002", "Validation", strret1)

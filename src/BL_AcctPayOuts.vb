@@ -468,7 +468,7 @@ Public Class BL_AcctPayOuts
                     str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
                     StrRet(1) = strerrmsg
-                    StrRet(0) = retval
+                    StrRet(0) = "0"
                     FnRecValdn = StrRet
                     Exit Function
                 End If
