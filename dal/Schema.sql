@@ -15,8 +15,6 @@ CREATE TABLE LON_tScrGroup (ScrID TEXT PRIMARY KEY, GroupID TEXT NOT NULL);
 -- Products that allow an interest deviation (IsIntDev Y/N) and its spread limits.
 CREATE TABLE LON_tPrdIntDev (PrdID TEXT PRIMARY KEY, IsIntDev TEXT NOT NULL, MinIntSpread REAL, MaxIntSpread REAL);
 -- Masters that other screens share (IF NOT EXISTS: another area may create them first).
-CREATE TABLE IF NOT EXISTS SAM_tDesignation (DgnCd TEXT PRIMARY KEY);
-CREATE TABLE IF NOT EXISTS SAM_tEmployee (BrID TEXT NOT NULL, EmpID TEXT NOT NULL, DgnCd TEXT NOT NULL);
 -- Limit-cancellation (ERT) records, one per account.
 CREATE TABLE IF NOT EXISTS SAM_tERT (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
 -- Applications, appraisal and documents
@@ -53,7 +51,6 @@ CREATE TABLE LON_tDemandHdr (DemandHdrID TEXT NOT NULL, BrID TEXT NOT NULL, PrdI
 -- The charges each product levies.
 CREATE TABLE LON_tPrdCharge (PrdID TEXT NOT NULL, ChargeId TEXT NOT NULL);
 -- The account entry record; the account creation screens may define it too.
-CREATE TABLE IF NOT EXISTS LON_tInstEnt (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, OpeningDt TEXT);
 CREATE TABLE SAM_tChargeEntity (ChargeId TEXT PRIMARY KEY, ChargeName TEXT NOT NULL);
 CREATE TABLE SAM_tSplRateMst (SplRateID TEXT PRIMARY KEY, SplRateName TEXT NOT NULL, HighLevel TEXT);
 CREATE TABLE SAM_tInterestMaster (CODE TEXT PRIMARY KEY, DESCR TEXT NOT NULL, SEQORDER TEXT);
@@ -61,3 +58,15 @@ CREATE TABLE SAM_tInterestMaster (CODE TEXT PRIMARY KEY, DESCR TEXT NOT NULL, SE
 CREATE TABLE LON_tNachMandateReg (BrID TEXT NOT NULL, AcctID TEXT NOT NULL, Uniqueid TEXT NOT NULL);
 CREATE TABLE Lon_tNachmandate (BrID TEXT NOT NULL, PrdID TEXT, AcctID TEXT, Uniqueid TEXT);
 CREATE TABLE SAM_tAdvDetl (BrID TEXT NOT NULL, AdvID TEXT NOT NULL, AdvName TEXT);
+-- Account creation, schedules and payouts
+-- A loan account's record on the account creation screens, its approval state and its dates (ISO yyyy-MM-dd).
+CREATE TABLE LON_tInstEnt (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, IsApproved TEXT NOT NULL DEFAULT 'N', ExpiryDt TEXT, OverdueDt TEXT, ClosedDt TEXT, OpeningDt TEXT, PRIMARY KEY (BrID, PrdID, AcctID));
+CREATE TABLE SAM_tDesignation (DgnCd TEXT PRIMARY KEY, DgnName TEXT);
+CREATE TABLE SAM_tEmployee (BrID TEXT NOT NULL, EmpID TEXT NOT NULL, DgnCd TEXT NOT NULL, PRIMARY KEY (BrID, EmpID));
+-- Repayment schedule revisions and special settlements of a loan account.
+CREATE TABLE LON_tAcctSchDetl (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, RevID TEXT NOT NULL, IsApproved TEXT NOT NULL DEFAULT 'N', PRIMARY KEY (BrID, PrdID, AcctID, RevID));
+CREATE TABLE LON_tAcctSplSett (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, IsApproved TEXT NOT NULL DEFAULT 'N', PRIMARY KEY (BrID, PrdID, AcctID));
+-- Payouts of a loan account, the payout types each loan account allows, and the bank's own accounts a payout may credit.
+CREATE TABLE SAM_tAcctPayOuts (PayOutID TEXT PRIMARY KEY, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, IsApproved TEXT NOT NULL DEFAULT 'N');
+CREATE TABLE LON_tAcctPayOutType (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, PayOutType TEXT NOT NULL, PRIMARY KEY (BrID, PrdID, AcctID, PayOutType));
+CREATE TABLE SAM_tAcctMst (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, AcctName TEXT NOT NULL, PRIMARY KEY (BrID, PrdID, AcctID));

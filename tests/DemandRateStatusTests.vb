@@ -3,7 +3,7 @@
 Public Class DemandRateStatusTests
     Private Const Rows As String = "INSERT INTO SAM_tBranch VALUES ('001','Main');INSERT INTO SAM_tBranch VALUES ('002','East');" &
         "INSERT INTO SAM_tProduct VALUES ('L01','Loan');INSERT INTO LON_tAcctMst VALUES ('001','L01','1001');" &
-        "INSERT INTO LON_tAcctMst VALUES ('002','L01','2001');INSERT INTO LON_tInstEnt VALUES ('001','L01','1001','2026-06-01');" &
+        "INSERT INTO LON_tAcctMst VALUES ('002','L01','2001');INSERT INTO LON_tInstEnt (BrID,PrdID,AcctID,OpeningDt) VALUES ('001','L01','1001','2026-06-01');" &
         "INSERT INTO LON_tPrdCharge VALUES ('L01','C01');INSERT INTO SAM_tChargeEntity VALUES ('C01','Processing fee');" &
         "INSERT INTO SAM_tSplRateMst VALUES ('S01','Staff rate',NULL);INSERT INTO SAM_tInterestMaster VALUES ('I01','Base rate','1');" &
         "INSERT INTO LON_tNachMandateReg VALUES ('001','1001','UMRN1');INSERT INTO LON_tNachMandateReg VALUES ('002','2001','UMRN2');" &
@@ -223,7 +223,7 @@ Public Class DemandRateStatusTests
     <InlineData("BL_Nparegular", "1")>
     Public Sub RecordedStatusOutranksAFailedCheckOnlyForNpa(ByVal blName As String, ByVal expected As String)
         ' Nparegular (like NachAccStatus) answers "1" for a recorded account even when a check failed.
-        FreshDb(Rows, "INSERT INTO Lon_tNachmandate VALUES ('002','L01','2001','UMRN2')", "INSERT INTO LON_tInstEnt VALUES ('002','L01','2001','2026-06-01')")
+        FreshDb(Rows, "INSERT INTO Lon_tNachmandate VALUES ('002','L01','2001','UMRN2')", "INSERT INTO LON_tInstEnt (BrID,PrdID,AcctID,OpeningDt) VALUES ('002','L01','2001','2026-06-01')")
         Assert.Equal(expected, Status(blName, "CLERK", "002", "L01", "2001")(0))
     End Sub
 

@@ -10,7 +10,7 @@ Public Class LetterMortSuitTests
         "INSERT INTO LON_tScrGroup VALUES ('SJ','JL');INSERT INTO LON_tScrGroup VALUES ('SL','LOD');" &
         "INSERT INTO LON_tPrdIntDev VALUES ('L01','Y',1,2);INSERT INTO LON_tLnApplnReg VALUES ('A1','C1','001','L01','');" &
         "INSERT INTO SAM_tCustomer VALUES ('C1','One','001');INSERT INTO LON_tSectorType VALUES ('S1','Agriculture','');" &
-        "INSERT INTO SAM_tDesignation VALUES ('MGR');INSERT INTO SAM_tEmployee VALUES ('001','E1','MGR')"
+        "INSERT INTO SAM_tDesignation VALUES ('MGR','Manager');INSERT INTO SAM_tEmployee VALUES ('001','E1','MGR')"
 
     ' A message with the given operation, screen, TBLCONTROL row and rows (business date 2026-12-15).
     Private Shared Function Msg(ByVal op As String, ByVal scr As String, ByVal ctl As String, ByVal ParamArray rows() As String) As String
