@@ -35,7 +35,7 @@ Public Class BL_LONJlMktRt
     Public Function FuncInitComp()
 
         Try
-            objDAL.FuncInitComp()
+            FuncInitComp = objDAL.FuncInitComp()
         Catch
             Throw
         Finally
