@@ -11,11 +11,11 @@ Namespace WELNONO.DAL_Loans
             Return FnRatesXML(objDA.FnGetDataTable("SELECT PrdID, JwlType, EffDt, MktRt FROM LON_tJwlMktRt ORDER BY PrdID, EffDt, JwlType"))
         End Function
 
-        ' The product's market rates in force on the business date strBDate (those of its latest
-        ' effective date on or before it), as XML.
+        ' The product's market rates in force on the business date strBDate, as XML: for each jewel
+        ' type the rate of its latest effective date on or before it.
         Public Function FuncLON_sSelJwlMktRtVal(ByVal strUnqID As String, ByVal strBDate As String, ByVal strPrdID As String) As String
-            Return FnRatesXML(objDA.FnGetDataTable("SELECT PrdID, JwlType, EffDt, MktRt FROM LON_tJwlMktRt WHERE PrdID = @p0 AND EffDt = " &
-                "(SELECT MAX(EffDt) FROM LON_tJwlMktRt WHERE PrdID = @p0 AND EffDt <= @p1) ORDER BY JwlType", strPrdID, strBDate))
+            Return FnRatesXML(objDA.FnGetDataTable("SELECT PrdID, JwlType, EffDt, MktRt FROM LON_tJwlMktRt m WHERE PrdID = @p0 AND EffDt = " &
+                "(SELECT MAX(EffDt) FROM LON_tJwlMktRt r WHERE r.PrdID = m.PrdID AND r.JwlType = m.JwlType AND r.EffDt <= @p1) ORDER BY JwlType", strPrdID, strBDate))
         End Function
 
         Private Function FnRatesXML(ByVal dt As DataTable) As String
