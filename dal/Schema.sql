@@ -14,9 +14,6 @@ CREATE TABLE LON_tLCCreation (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TE
 CREATE TABLE LON_tScrGroup (ScrID TEXT PRIMARY KEY, GroupID TEXT NOT NULL);
 -- Products that allow an interest deviation (IsIntDev Y/N) and its spread limits.
 CREATE TABLE LON_tPrdIntDev (PrdID TEXT PRIMARY KEY, IsIntDev TEXT NOT NULL, MinIntSpread REAL, MaxIntSpread REAL);
--- Masters that other screens share (IF NOT EXISTS: another area may create them first).
--- Limit-cancellation (ERT) records, one per account.
-CREATE TABLE IF NOT EXISTS SAM_tERT (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
 -- Applications, appraisal and documents
 -- In-principal / risk assessment records; other banks and their branches.
 CREATE TABLE BRS_tInstEnt (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, OBnkID TEXT, OBrID TEXT, PRIMARY KEY (BrID, PrdID, AcctID));
@@ -70,3 +67,11 @@ CREATE TABLE LON_tAcctSplSett (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID T
 CREATE TABLE SAM_tAcctPayOuts (PayOutID TEXT PRIMARY KEY, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, IsApproved TEXT NOT NULL DEFAULT 'N');
 CREATE TABLE LON_tAcctPayOutType (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, PayOutType TEXT NOT NULL, PRIMARY KEY (BrID, PrdID, AcctID, PayOutType));
 CREATE TABLE SAM_tAcctMst (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, AcctName TEXT NOT NULL, PRIMARY KEY (BrID, PrdID, AcctID));
+-- Repayments, cheques, receipts and other loan functions
+-- Jewel loan market rates: the rate of each jewel type of a product from its effective date.
+CREATE TABLE LON_tJwlMktRt (PrdID TEXT NOT NULL, JwlType TEXT NOT NULL, EffDt TEXT NOT NULL, MktRt TEXT NOT NULL, PRIMARY KEY (PrdID, JwlType, EffDt));
+-- Limit-cancellation (ERT) records, one per account.
+CREATE TABLE SAM_tERT (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
+CREATE TABLE Lon_tprdchange (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
+-- Receipt number modification records.
+CREATE TABLE DEP_tDupCertDetl (BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL);
