@@ -126,7 +126,7 @@ Public Class RepaymentChequeTests
     Public Shared ReadOnly RecFailures As New TheoryData(Of String, String, String, String, String, String, String)
     Shared Sub New()
         For Each s As Object() In RecScreens
-            RecFailures.Add(s(0), s(1), "009", "L01", "1001", "V025,V002", "The Branch is not a valid branch.")
+            RecFailures.Add(s(0), s(1), "009", "L01", "1001", "V025,V002", "The Branch entered is not valid.")
             RecFailures.Add(s(0), s(1), "001", "L99", "1001", "V002", "The Product entered does not exist.")
             RecFailures.Add(s(0), s(1), "001", "L01", "9999", "V002", "The Account entered does not exist.")
         Next
@@ -201,7 +201,7 @@ Public Class RepaymentChequeTests
         FreshDb(Rows, Receipt, "INSERT INTO LON_tAcctMst VALUES ('001','L01','1002')")
         Dim result() As String = Answer(blName, "FnChkARCAcctID", "U1", "001", "L01", "1001", "", "en-US", "M")
         Assert.Equal({"-1", "V023"}, {result(0), Codes(result)})
-        Assert.Contains("The Account already exists.", result(1))
+        Assert.Contains("The Account entered already exists.", result(1))
         Assert.Contains("Details Already Exist!", Answer(blName, "FnChkARCAcctID", "U1", "001", "L01", "1001", "", "en-US", "N")(1))
         result = Answer(blName, "FnChkARCAcctID", "U1", "001", "L01", "1002", "", "en-US", "M")
         Assert.Equal({"0", "V031"}, {result(0), Codes(result)})
@@ -211,13 +211,13 @@ Public Class RepaymentChequeTests
     ' The master check looks in the branch, product and account masters; the view check in the
     ' receipt records. Codes 1/11, 2/22, 3/33 name the field; another finds nothing.
     <Theory>
-    <InlineData("001", 1, "V023", "V023", "The Branch already exists.")>
+    <InlineData("001", 1, "V023", "V023", "The Branch entered already exists.")>
     <InlineData("002", 11, "V023", "V031", "The Branch ")>
     <InlineData("009", 1, "V031", "V031", "The Branch does not exist.")>
-    <InlineData("L01", 22, "V023", "V023", "The Product already exists.")>
+    <InlineData("L01", 22, "V023", "V023", "The Product entered already exists.")>
     <InlineData("L02", 2, "V023", "V031", "The Product ")>
     <InlineData("L99", 2, "V031", "V031", "The Product does not exist.")>
-    <InlineData("1001", 3, "V023", "V023", "The Account already exists.")>
+    <InlineData("1001", 3, "V023", "V023", "The Account entered already exists.")>
     <InlineData("1002", 33, "V023", "V031", "The Account ")>
     <InlineData("9999", 3, "V031", "V031", "The Account does not exist.")>
     <InlineData("001", 4, "V031", "V031", "The  does not exist.")>
