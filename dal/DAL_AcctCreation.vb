@@ -1,5 +1,3 @@
-Imports WELNONOFRW.FRW.TTDeveloper
-
 Namespace WELNONO.DAL_Loans
     ' The loan account screens that check a rate against the product's interest deviation
     ' (LON_tPrdIntDev): account creation and the repayment schedule.
@@ -10,10 +8,10 @@ Namespace WELNONO.DAL_Loans
             MyBase.New(strTable)
         End Sub
 
-        ' Element 0 "-1" and the product's row (column IsIntDev: "Y" when a rate may deviate) as
-        ' XML when the product has a deviation setting; "0" otherwise.
+        ' Element 0 "-1" and whether the product allows an interest deviation (column IsIntDev "Y"
+        ' or "N") as XML; a product without deviation limits allows none.
         Public Function FnIntDiv(ByVal strUnqID As String, ByVal strPrdID As String) As String()
-            Return FnRows("PRDINTDEV", objDA.FnGetDataTable("SELECT IsIntDev FROM LON_tPrdIntDev WHERE PrdID = @p0", strPrdID))
+            Return FnRows("PRDINTDEV", objDA.FnGetDataTable("SELECT COALESCE((SELECT IsIntDev FROM LON_tPrdIntDev WHERE PrdID = @p0), 'N') AS IsIntDev", strPrdID))
         End Function
 
         ' Element 0 "-1" and the product's allowed spreads (MinIntSpread, MaxIntSpread) as XML when
@@ -21,23 +19,15 @@ Namespace WELNONO.DAL_Loans
         Public Function FnIntDivVal(ByVal strUnqID As String, ByVal strPrdID As String) As String()
             Return FnRows("PRDINTDEV", objDA.FnGetDataTable("SELECT MinIntSpread, MaxIntSpread FROM LON_tPrdIntDev WHERE PrdID = @p0", strPrdID))
         End Function
-
-        ' Element 0 "-1" when dt has rows, "0" when not; element 1 the rows as XML.
-        Protected Function FnRows(ByVal strName As String, ByVal dt As DataTable) As String()
-            Dim ds As New DataSet(strName)
-            dt.TableName = strName
-            ds.Tables.Add(dt)
-            Return New String() {FnFound(dt), New StrManip().FnDSToXML(ds)}
-        End Function
     End Class
 
-    ' Data checks of the loan account creation screens; the screen's table is LON_tInstEnt, one
-    ' record per account with its approval state.
-    Public Class DAL_AcctCreation
+    ' The checks that the loan account creation and letter-of-credit screens share. The screen's
+    ' table (StrTable) holds one record per account with its approval state (IsApproved).
+    Public MustInherit Class DAL_LoanEntry
         Inherits DAL_AcctIntDev
 
-        Public Sub New()
-            MyBase.New("LON_tInstEnt")
+        Protected Sub New(ByVal strTable As String)
+            MyBase.New(strTable)
         End Sub
 
         ' "-1" in element 0 when the loan account is held under that branch and product.
@@ -45,17 +35,10 @@ Namespace WELNONO.DAL_Loans
             Return New String() {FnAcctIDchk(strUnqID, strBrID, strPrdID, strAcctID), ""}
         End Function
 
-        ' Renewal: "-1" in element 0 when the loan account is held and its account record has been
-        ' approved.
-        Public Function FnCheckAcctIDRen(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
-            Return New String() {FnFound(objDA.FnGetDataTable("SELECT i.AcctID FROM LON_tInstEnt i JOIN LON_tAcctMst a ON a.BrID = i.BrID AND a.PrdID = i.PrdID AND a.AcctID = i.AcctID " &
-                "WHERE i.BrID = @p0 AND i.PrdID = @p1 AND i.AcctID = @p2 AND i.IsApproved = 'Y'", strBrID, strPrdID, strAcctID)), ""}
-        End Function
-
         ' Element 0 "-1" and the account record's approval state (IsApproved "Y" or "N") as XML
-        ' when the account has a record; "0" otherwise.
+        ' when the account has a record in the screen's table; "0" otherwise.
         Public Function FnChkApproveStatus(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
-            Return FnRows("APPROVE", objDA.FnGetDataTable("SELECT IsApproved FROM LON_tInstEnt WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2", strBrID, strPrdID, strAcctID))
+            Return FnRows("APPROVE", objDA.FnGetDataTable("SELECT IsApproved FROM " & StrTable & " WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2", strBrID, strPrdID, strAcctID))
         End Function
 
         ' Element 0 "-1" and the product group of the screen (DL, CCR, LOD, JL) as XML, first
@@ -98,6 +81,23 @@ Namespace WELNONO.DAL_Loans
         ' product.
         Public Function FnCheckAlterAcctID(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAlterAcctID As String) As String()
             Return New String() {FnAcctIDchk(strUnqID, strBrID, strPrdID, strAlterAcctID), ""}
+        End Function
+    End Class
+
+    ' Data checks of the loan account creation screens; the screen's table is LON_tInstEnt, one
+    ' record per account with its approval state.
+    Public Class DAL_AcctCreation
+        Inherits DAL_LoanEntry
+
+        Public Sub New()
+            MyBase.New("LON_tInstEnt")
+        End Sub
+
+        ' Renewal: "-1" in element 0 when the loan account is held and its account record has been
+        ' approved.
+        Public Function FnCheckAcctIDRen(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
+            Return New String() {FnFound(objDA.FnGetDataTable("SELECT i.AcctID FROM LON_tInstEnt i JOIN LON_tAcctMst a ON a.BrID = i.BrID AND a.PrdID = i.PrdID AND a.AcctID = i.AcctID " &
+                "WHERE i.BrID = @p0 AND i.PrdID = @p1 AND i.AcctID = @p2 AND i.IsApproved = 'Y'", strBrID, strPrdID, strAcctID)), ""}
         End Function
     End Class
 End Namespace

@@ -43,12 +43,7 @@ Namespace WELNONO.DAL_Loans
         ' Element 0 "-1" and the security's record of the security master as XML when the security
         ' code is there; "0" otherwise.
         Public Function FnSecTypeChk(ByVal strUnqID As String, ByVal strSecCode As String) As String()
-            Dim dt As DataTable = objDA.FnGetDataTable("SELECT SecCode, SecName, TopLevel FROM LON_tSecMaster WHERE SecCode = @p0", strSecCode)
-            If dt.Rows.Count = 0 Then Return New String() {"0", ""}
-            Dim ds As New DataSet("LON_tSecMaster")
-            dt.TableName = "LON_tSecMaster"
-            ds.Tables.Add(dt)
-            Return New String() {"-1", New StrManip().FnDSToXML(ds)}
+            Return FnRows("LON_tSecMaster", objDA.FnGetDataTable("SELECT SecCode, SecName, TopLevel FROM LON_tSecMaster WHERE SecCode = @p0", strSecCode))
         End Function
 
         ' "-1" when a collateral record of that collateral ID exists.

@@ -34,11 +34,7 @@ Namespace WELNONO.DAL_Loans
         Public Function FnGetOpeDt(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
             Dim dt As DataTable = objDA.FnGetDataTable("SELECT COALESCE(MAX(i.OpeningDt), '') AS OpeningDt FROM LON_tAcctMst a LEFT JOIN LON_tInstEnt i ON i.BrID = a.BrID AND i.PrdID = a.PrdID AND i.AcctID = a.AcctID " &
                 "WHERE a.BrID = @p0 AND a.PrdID = @p1 AND a.AcctID = @p2 GROUP BY a.AcctID", strBrID, strPrdID, strAcctID)
-            If dt.Rows.Count = 0 Then Return New String() {"0", ""}
-            Dim ds As New DataSet("OPENINGDT")
-            dt.TableName = "LON_tInstEnt"
-            ds.Tables.Add(dt)
-            Return New String() {"-1", New StrManip().FnDSToXML(ds)}
+            Return FnRows("LON_tInstEnt", dt)
         End Function
     End Class
 End Namespace

@@ -27,12 +27,7 @@ Namespace WELNONO.DAL_Loans
         ' Element 0 "-1" and the account's record as XML when the branch holds the account, under
         ' any product; "0" otherwise.
         Public Overloads Function FnLngetSecValiddata(ByVal strUnqID As String, ByVal strBrID As String, ByVal strAcctID As String) As String()
-            Dim dt As DataTable = objDA.FnGetDataTable("SELECT * FROM LON_tAcctMst WHERE BrID = @p0 AND AcctID = @p1", strBrID, strAcctID)
-            If dt.Rows.Count = 0 Then Return New String() {"0", ""}
-            Dim ds As New DataSet("LON_tAcctMst")
-            dt.TableName = "LON_tAcctMst"
-            ds.Tables.Add(dt)
-            Return New String() {"-1", New StrManip().FnDSToXML(ds)}
+            Return FnRows("LON_tAcctMst", objDA.FnGetDataTable("SELECT * FROM LON_tAcctMst WHERE BrID = @p0 AND AcctID = @p1", strBrID, strAcctID))
         End Function
     End Class
 End Namespace

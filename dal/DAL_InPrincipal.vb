@@ -16,12 +16,12 @@ Namespace WELNONO.DAL_Loans
 
         ' The screen's records, as XML.
         Public Function FuncInitComp() As String
-            Return FnToXml(objDA.FnGetDataTable("SELECT * FROM " & StrTable & " ORDER BY BrID, PrdID, AcctID"))
+            Return FnRows(StrTable, objDA.FnGetDataTable("SELECT * FROM " & StrTable & " ORDER BY BrID, PrdID, AcctID"))(1)
         End Function
 
         ' The record of one account, as XML (no row when the screen holds none).
         Public Function FuncBRS_sSelAcctCreation(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String
-            Return FnToXml(FnRecord(strBrID, strPrdID, strAcctID))
+            Return FnRows(StrTable, FnRecord(strBrID, strPrdID, strAcctID))(1)
         End Function
 
         ' Element 0 "-1" when the screen holds a record of the account under the product, "0" otherwise.
@@ -32,8 +32,7 @@ Namespace WELNONO.DAL_Loans
         ' Element 0 "-1" and the record as XML when the screen holds it, so that it may be modified;
         ' "0" otherwise.
         Public Function Fn_schkModBRSAcctCreation(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
-            Dim dt As DataTable = FnRecord(strBrID, strPrdID, strAcctID)
-            Return New String() {FnFound(dt), FnToXml(dt)}
+            Return FnRows(StrTable, FnRecord(strBrID, strPrdID, strAcctID))
         End Function
 
         ' "-1" when the record may be deleted: no loan account has been opened for it yet.
@@ -53,13 +52,6 @@ Namespace WELNONO.DAL_Loans
 
         Private Function FnRecord(ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As DataTable
             Return objDA.FnGetDataTable("SELECT * FROM " & StrTable & " WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2", strBrID, strPrdID, strAcctID)
-        End Function
-
-        Private Function FnToXml(ByVal dt As DataTable) As String
-            Dim ds As New DataSet(StrTable)
-            dt.TableName = StrTable
-            ds.Tables.Add(dt)
-            Return New StrManip().FnDSToXML(ds)
         End Function
     End Class
 

@@ -37,16 +37,19 @@ Namespace WELNONO.DAL_Loans
 
         ' Element 0 "-1" and the account's record as XML when the account is held; "0" otherwise.
         Public Function FnLngetSecValiddata(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
-            Dim dt As DataTable = FnAcct(strBrID, strPrdID, strAcctID)
-            If dt.Rows.Count = 0 Then Return New String() {"0", ""}
-            Dim ds As New DataSet("LON_tAcctMst")
-            dt.TableName = "LON_tAcctMst"
-            ds.Tables.Add(dt)
-            Return New String() {"-1", New StrManip().FnDSToXML(ds)}
+            Return FnRows("LON_tAcctMst", FnAcct(strBrID, strPrdID, strAcctID))
         End Function
 
         Private Function FnAcct(ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As DataTable
             Return objDA.FnGetDataTable("SELECT * FROM LON_tAcctMst WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2", strBrID, strPrdID, strAcctID)
+        End Function
+
+        ' Element 0 "-1" when dt has rows, "0" when not; element 1 the rows as XML, named strName.
+        Protected Function FnRows(ByVal strName As String, ByVal dt As DataTable) As String()
+            Dim ds As New DataSet(strName)
+            dt.TableName = strName
+            ds.Tables.Add(dt)
+            Return New String() {FnFound(dt), New StrManip().FnDSToXML(ds)}
         End Function
 
         Protected Function FnFound(ByVal dt As DataTable) As String
