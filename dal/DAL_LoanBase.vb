@@ -51,9 +51,5 @@ Namespace WELNONO.DAL_Loans
             ds.Tables.Add(dt)
             Return New String() {FnFound(dt), New StrManip().FnDSToXML(ds)}
         End Function
-
-        Protected Function FnFound(ByVal dt As DataTable) As String
-            Return If(dt.Rows.Count > 0, "-1", "0")
-        End Function
     End Class
 End Namespace

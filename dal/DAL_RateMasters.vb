@@ -70,9 +70,5 @@ Namespace WELNONO.DAL_Loans
             If dt.Rows.Count = 0 Then Return New String() {"-1", ""}
             Return New String() {"1", CStr(dt.Rows(0)(0))}
         End Function
-
-        Private Function FnFound(ByVal dt As DataTable) As String
-            Return If(dt.Rows.Count > 0, "-1", "0")
-        End Function
     End Class
 End Namespace

@@ -10,6 +10,11 @@ Namespace WELNONO
         Public Function FnIsValidBrId(ByVal strUnqID As String, ByVal strBrID As String, ByVal strOprBrID As String, ByVal strMnuID As String) As Boolean
             Return objDA.FnGetDataTable("SELECT BrID FROM SAM_tBranch WHERE BrID = @p0 AND (BrID = @p1 OR EXISTS (SELECT 1 FROM SAM_tBrAccess WHERE OprBrID = @p1 AND MnuID = @p2 AND BrID = @p0))", strBrID, strOprBrID, strMnuID).Rows.Count > 0
         End Function
+
+        ' "-1" when the look-up found a row, "0" when not: the answer of a check that passed or failed.
+        Protected Function FnFound(ByVal dt As DataTable) As String
+            Return If(dt.Rows.Count > 0, "-1", "0")
+        End Function
     End Class
 
     ' Look-ups that return a name for an id, "" when the id is unknown.
