@@ -37,9 +37,7 @@ Public Class AccountTests
     End Function
 
     Private Shared Function Call1(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As String()
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_AcctPayOuts).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Captions
-        Return CallByName(bl, fn, CallType.Method, args)
+        Return RunWith(Captions, blName, fn, args)
     End Function
 
     Private Shared Sub Expect(ByVal status As String, ByVal expected As String, ByVal result() As String)

@@ -25,9 +25,7 @@ Public Class ApplicationTests
 
     ' Calls a BL function as a caller would, with this area's captions.
     Private Shared Function Call1(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As Object
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Cap
-        Return CallByName(bl, fn, CallType.Method, args)
+        Return RunWith(Cap, blName, fn, args)
     End Function
 
     Private Shared Function Inst(ByVal br As String, ByVal prd As String, ByVal acct As String, Optional ByVal obnk As String = "B01", Optional ByVal obr As String = "OB1") As String

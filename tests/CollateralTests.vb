@@ -27,9 +27,7 @@ Public Class CollateralTests
 
     ' Creates the BL class, gives it the captions (where it has them) and calls the function.
     Private Shared Function Go(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As String()
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_CollDetl).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        If bl.GetType().GetProperty("ScrXmlCaption") IsNot Nothing Then bl.ScrXmlCaption = Cap
-        Return CallByName(bl, fn, CallType.Method, args)
+        Return RunWith(Cap, blName, fn, args)
     End Function
 
     Private Shared Function Coll(ByVal tag As String, Optional ByVal sec As String = "", Optional ByVal collID As String = "C1", Optional ByVal acct As String = "1001",

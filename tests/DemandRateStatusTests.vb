@@ -20,9 +20,7 @@ Public Class DemandRateStatusTests
 
     ' Calls a BL function as a caller would, with this area's captions.
     Private Shared Function Exec(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As Object
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Cap
-        Return CallByName(bl, fn, CallType.Method, args)
+        Return RunWith(Cap, blName, fn, args)
     End Function
 
     Private Shared Function Demand(ByVal blName As String, ByVal br As String, ByVal prd As String, ByVal acct As String, Optional ByVal dt As String = "2026-12-15") As String()

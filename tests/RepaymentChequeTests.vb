@@ -12,9 +12,7 @@ Public Class RepaymentChequeTests
 
     ' Calls a BL function with this area's captions.
     Private Shared Function RunCap(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As Object
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Captions
-        Return CallByName(bl, fn, CallType.Method, args)
+        Return RunWith(Captions, blName, fn, args)
     End Function
 
     Private Shared Function Answer(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As String()

@@ -34,8 +34,13 @@ Public Module TestDb
 
     ' Creates a BL class by name, sets its caption and calls one of its functions late bound.
     Public Function Run(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As Object
+        Return RunWith(Caption, blName, fn, args)
+    End Function
+
+    ' The same with other captions; a class without the ScrXmlCaption property gets none.
+    Public Function RunWith(ByVal captions As String, ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As Object
         Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Caption
+        If bl.GetType().GetProperty("ScrXmlCaption") IsNot Nothing Then bl.ScrXmlCaption = captions
         Return CallByName(bl, fn, CallType.Method, args)
     End Function
 End Module
