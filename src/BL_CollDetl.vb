@@ -262,7 +262,7 @@ Here:
             StrRet(0) = "-1"
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
-            objXMLMsg.FuncGetXMLString(XMLmsg, dssecTemp, New DataSet, strerrmsg)
+            objXMLMsg.FuncGetXMLString(XMLmsg, dssecTemp, dsOM, strerrmsg)
             Dim CountrollbackIDchk, Coll_ID, CollExists As Object
             CountrollbackIDchk = dssecTemp.Tables(0).Rows(0)("evOprtnTag")
             Coll_ID = dsOM.Tables("LON_tCollatDetl").Rows(0)("Coll_ID")

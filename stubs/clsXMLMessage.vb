@@ -8,7 +8,7 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
     Public Class clsXMLMessage
         Private Const EntTable As String = "ENTVAR"
 
-        ' Fills ds with the record's tables and ColnEntVar with one Collection (NAME, VALUE) per
+        ' Fills ds (emptied first) with the record's tables and ColnEntVar with one Collection (NAME, VALUE) per
         ' entity variable.
         Public Sub FuncGetXMLString(ByVal strXml As String, ByRef ColnEntVar() As Collection, ByRef ds As DataSet, ByRef strErrMsg As String, Optional ByVal strSchema As String = "")
             Dim dtEnt As DataTable = FnSplitEnt(strXml, ds, strSchema)
@@ -33,6 +33,7 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
 
         Private Function FnSplitEnt(ByVal strXml As String, ByRef ds As DataSet, ByVal strSchema As String) As DataTable
             If ds Is Nothing Then ds = New DataSet
+            ds.Clear()
             Call New StrManip().FnFillDS(ds, strXml, strSchema)
             If Not ds.Tables.Contains(EntTable) Then Return Nothing
             Dim dtEnt As DataTable = ds.Tables(EntTable)
