@@ -47,7 +47,6 @@ CREATE TABLE LON_tInsHead (InsCode TEXT PRIMARY KEY, InsCatg TEXT NOT NULL, TopL
 CREATE TABLE LON_tDemandHdr (DemandHdrID TEXT NOT NULL, BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL, BusnDt TEXT);
 -- The charges each product levies.
 CREATE TABLE LON_tPrdCharge (PrdID TEXT NOT NULL, ChargeId TEXT NOT NULL);
--- The account entry record; the account creation screens may define it too.
 CREATE TABLE SAM_tChargeEntity (ChargeId TEXT PRIMARY KEY, ChargeName TEXT NOT NULL);
 CREATE TABLE SAM_tSplRateMst (SplRateID TEXT PRIMARY KEY, SplRateName TEXT NOT NULL, HighLevel TEXT);
 CREATE TABLE SAM_tInterestMaster (CODE TEXT PRIMARY KEY, DESCR TEXT NOT NULL, SEQORDER TEXT);

@@ -118,13 +118,13 @@ Public Class BL_AcctCreation
                             strBrID = ds.Tables("LON_tInstEnt").Rows(0).Item("BrID")
                             strPrdID = ds.Tables("LON_tInstEnt").Rows(0).Item("PrdID")
                             strAcctID = ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID")
-                            strLclRet = objDAL.FnCheckAcctIDRen(strUnqID, strBrID, strPrdID, strAcctID)
+                            strRet = objDAL.FnCheckAcctIDRen(strUnqID, strBrID, strPrdID, strAcctID)
 
-                            If strLclRet(0) = "0" Then
+                            If strRet(0) = "0" Then
 
                                 strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strlang, "MSG"))
                                 strLclRet(1) = strErrMsg
-                                strRet(0) = "0"
+                                strLclRet(0) = "0"
 
                             End If
                         End If
@@ -138,20 +138,19 @@ Public Class BL_AcctCreation
                         strBrID = ds.Tables("LON_tInstEnt").Rows(0).Item("BrID")
                         strPrdID = ds.Tables("LON_tInstEnt").Rows(0).Item("PrdID")
                         strAcctID = ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID")
-                        strLclRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
+                        strRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
 
-                        If strLclRet(0) = "0" Then
+                        If strRet(0) = "0" Then
 
                             strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strlang, "MSG"))
                             strLclRet(1) = strErrMsg
-                            strRet(0) = "0"
+                            strLclRet(0) = "0"
 
                         End If
                     End If
                 End If
-                ' Only strLclRet(0) sets the returned status; the strRet(0) assignments inside
-                ' the branches are overwritten here. It is "-1" when nothing failed, or
-                ' whatever the last account lookup returned.
+                ' Only strLclRet(0) sets the returned status: "-1" when nothing failed, "0"
+                ' otherwise.
                 strRet(0) = strLclRet(0)
                 strRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
                 Return strRet
@@ -183,13 +182,13 @@ Public Class BL_AcctCreation
                         strBrID = ds.Tables("LON_tInstEnt").Rows(0).Item("BrID")
                         strPrdID = ds.Tables("LON_tInstEnt").Rows(0).Item("PrdID")
                         strAcctID = ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID")
-                        strLclRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
+                        strRet = objDAL.FnCheckAcctID(strUnqID, strBrID, strPrdID, strAcctID)
 
-                        If strLclRet(0) = "0" Then
+                        If strRet(0) = "0" Then
 
                             strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strlang, "MSG"))
                             strLclRet(1) = strErrMsg
-                            strRet(0) = "0"
+                            strLclRet(0) = "0"
 
                         End If
                     End If

@@ -181,7 +181,7 @@ Public Class BL_DefaultersLst
                                 dsxmlnew.Tables("ITEMDET").Rows(0).Item(k) = strgrid.Tables("ITEMDET").Rows(i).Item(k)
                             End If
                         Next
-                        If dsxmlnew.Tables("ITEMDET").Rows.Count > 0 Then
+                        If strgrid.Tables("ITEMDET").Rows(i).Item("GrdRecStatus") = "NI" Then
                             strActid = strActid + objthedll.FnXMLInAttrFrmt(dsxmlnew)
                         End If
 

@@ -51,8 +51,9 @@ Public Class BL_JLRepayment
             dsHdrDet = New DataSet
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
             For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
+                StrLclRet(0) = "-1"
                 ''Branch ID
-                If objBLVldn.Fn_SAM_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -65,7 +66,7 @@ Public Class BL_JLRepayment
                 ' field gets a message.
                 If IntResult <> 0 Then
                     ''Product ID
-                    If objBLVldn.Fn_SAM_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                    If objBLVldn.Fn_SAM_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
                     If StrLclRet(0) <> "-1" Then
@@ -75,7 +76,7 @@ Public Class BL_JLRepayment
                 End If
                 If IntResult <> 0 Then
                     ''Account ID
-                    If objBLVldn.Fn_SAM_sSelAcctID(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                    If objBLVldn.Fn_SAM_sSelAcctID(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
                     If StrLclRet(0) <> "-1" Then

@@ -155,9 +155,7 @@ Public Class BL_LnApplnReg
                 Dim SanctionBy As Object
                 SanctionBy = dsOM.Tables(0).Rows(0).Item("SanctionBy")
                 If SanctionBy <> "" Then
-                    strretval = objDAL.Fnsanctchk(s_Unqid, SanctionBy)
-
-                    If strretval <> "-1" Then
+                    If objDAL.Fnsanctchk(s_Unqid, SanctionBy) <> "-1" Then
                         intretval = "0"
                         StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "LON_tLnApplnReg", "SanctionBy")
                         strerrmsg1 = objthedll.FNReadResource("V002", s_LangCodegu, "MSG")

@@ -83,16 +83,12 @@ Public Class Cls_BL_SecMaster
                 retval = objDAL.FnSecNameChk(strDate, secname)
                 Select Case retval
                     Case Is = "-1"
-                        ' This runs after the key check, so under MC it sets strretval back to
-                        ' "-1" whatever that check decided.
                         If strOpTag = "NC" Or strOpTag = "GC" Then
                             strretval = "0"
                             StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "LON_tSecMaster", "SecName")
                             strerrmsg1 = objthedll.FNReadResource("V023", strLang, "MSG")
                             Dim strtempmsg As String = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strtempmsg)
-                        Else
-                            strretval = "-1"
                         End If
                 End Select
             End If

@@ -85,8 +85,6 @@ Public Class SectorType
                     strerrmsg1 = objthedll.FNReadResource("V023", strLang, "MSG")
                     Dim strtempmsg As String = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strtempmsg)
-                Else
-                    strretval = "-1"
                 End If
             End If
 

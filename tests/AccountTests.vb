@@ -62,6 +62,7 @@ Public Class AccountTests
     <InlineData("S1", "M", "PrdID=L99", "", "0", "V009,V015")>
     <InlineData("S1", "M", "AcctID=9999", "", "0", "V015")>
     <InlineData("S1", "M", "AcctID=", "", "-1", "")>
+    <InlineData("S1", "M", "BrID=002|PrdID=21|AcctID=2001", "", "0", "V012")>
     <InlineData("S1", "N", "AcctID=", "", "-1", "")>
     <InlineData("S1", "N", "", "", "0", "V150")>
     <InlineData("LS11", "M", "", "", "0", "V015")>
@@ -72,10 +73,13 @@ Public Class AccountTests
         Expect(status, codes, Key("FnKeyFieldValdtion", scr, op, inst, newAcct))
     End Sub
 
-    <Fact>
-    Public Sub RenewalScreensNeedAnApprovedAccount()
-        FreshDb(Rows, InstEnt & "('001','L01','1001','Y',NULL,NULL,NULL)")
-        Expect("-1", "", Key("FnKeyFieldValdtion", "LS14", "M", "", "1002"))
+    ' A held account does not hide a failed branch (002 is not open to the operating branch).
+    <Theory>
+    <InlineData("LS14", "M", "", "1002", "-1", "")>
+    <InlineData("LS11", "N", "BrID=002|PrdID=21|AcctID=2001", "", "0", "V012")>
+    Public Sub RenewalScreensNeedAnApprovedAccount(ByVal scr As String, ByVal op As String, ByVal inst As String, ByVal newAcct As String, ByVal status As String, ByVal codes As String)
+        FreshDb(Rows, InstEnt & "('001','L01','1001','Y',NULL,NULL,NULL),('002','21','2001','Y',NULL,NULL,NULL)")
+        Expect(status, codes, Key("FnKeyFieldValdtion", scr, op, inst, newAcct))
     End Sub
 
     <Fact>

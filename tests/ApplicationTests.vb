@@ -132,6 +132,7 @@ Public Class ApplicationTests
     <InlineData("N", "A9", "C1", "001", "L01", "", "-1", "")>
     <InlineData("NC", "A9", "C1", "001", "L01", "E9", "0", "The Sanctioned by entered")>
     <InlineData("MC", "A1", "C1", "001", "L01", "E1", "-1", "")>
+    <InlineData("MC", "A1", "C9", "001", "L01", "E1", "0", "The Customer entered")>
     <InlineData("M", "A1", "", "", "", "", "-1", "")>
     Public Sub ApplicationChecks(ByVal tag As String, ByVal laNo As String, ByVal cus As String, ByVal br As String, ByVal prd As String, ByVal sanct As String, ByVal status As String, ByVal text As String)
         FreshDb(Rows)
@@ -181,6 +182,7 @@ Public Class ApplicationTests
     <InlineData("C2", "1001:NI", "0", "V017")>
     <InlineData("C2", "9999:M,1001:M", "-1", "")>
     <InlineData("C2", "9999:M,9999:NI,1001:NI", "0", "V002,V017")>
+    <InlineData("C1", "9999:NI,1001:M", "0", "V002")>
     Public Sub DefaulterAccounts(ByVal cus As String, ByVal grd As String, ByVal status As String, ByVal codes1 As String)
         FreshDb(Rows)
         Dim ctl As New XElement("TBLCONTROL", New XAttribute("GDefaulterLst_GrdXml", Grid(If(grd = "", New String() {}, grd.Split(","c)))))
@@ -230,6 +232,7 @@ Public Class ApplicationTests
     <InlineData("M", "S9", "Industry", "", "0", "V002")>
     <InlineData("NC", "S2", "Agriculture", "", "0", "V023")>
     <InlineData("M", "S1", "Agriculture", "", "-1", "")>
+    <InlineData("M", "S9", "Agriculture", "", "0", "V002")>
     Public Sub SectorTypeChecks(ByVal tag As String, ByVal code As String, ByVal name As String, ByVal high As String, ByVal status As String, ByVal codes1 As String)
         FreshDb(Rows)
         Dim result() As String = Call1("SectorType", "FnRecValdtn", Msg(tag, $"<LON_tSectorType SectorCode=""{code}"" SectorName=""{name}"" HighLevel=""{high}""/>"))

@@ -210,6 +210,7 @@ Public Class CollateralTests
     <InlineData("NC", "S2", "Silver", "S9", "V002", "The Top level entered does not exist.")>
     <InlineData("NC", "S2", "Silver", "S2", "V002", "The Top level entered does not exist.")>
     <InlineData("A", "S2", "Silver", "S0", "V002", "The Security code entered does not exist.")>
+    <InlineData("MC", "S9", "Gold", "S0", "V002", "The Security code entered does not exist.")>
     <InlineData("GC", "S2", "Gold", "S0", "V023", "The Security name entered already exists.")>
     Public Sub SecurityChecksFail(ByVal tag As String, ByVal code As String, ByVal name As String, ByVal top As String, ByVal codes As String, ByVal text As String)
         FreshDb(Rows, Masters)

@@ -48,6 +48,18 @@ Public Class RepaymentChequeTests
         Assert.Equal(code, Codes(result))
     End Sub
 
+    ' Each header row is checked on its own: an unknown account in the second row fails; a row
+    ' that passes after a failed one adds no message.
+    <Theory>
+    <InlineData("L01", "9999", "V015")>
+    <InlineData("L99", "1001", "V009")>
+    Public Sub JLRepaymentChecksEveryHeaderRow(ByVal prd1 As String, ByVal acct2 As String, ByVal code As String)
+        FreshDb(Rows)
+        Dim result() As String = JLRepay($"<LON_tJLRepay BrID=""001"" PrdID=""{prd1}"" AcctID=""1001""/><LON_tJLRepay BrID=""001"" PrdID=""L01"" AcctID=""{acct2}""/>")
+        Assert.Equal("0", result(0))
+        Assert.Equal(code, Codes(result))
+    End Sub
+
     ' A business operation row that names no branch takes the operating branch.
     <Theory>
     <InlineData("001", "-1", "")>
