@@ -68,18 +68,17 @@ Public Class AccountTests
     <InlineData("LS11", "M", "", "", "0", "V015")>
     <InlineData("LS11", "M", "", "1002", "0", "V015")>
     <InlineData("LS11", "N", "AcctID=", "", "0", "V015")>
+    <InlineData("LS11", "N", "BrID=002|PrdID=21|AcctID=2001", "", "0", "V012")>
     Public Sub KeyFieldRules(ByVal scr As String, ByVal op As String, ByVal inst As String, ByVal newAcct As String, ByVal status As String, ByVal codes As String)
-        FreshDb(Rows)
+        ' Branch 002 is not open to the operating branch; its account 2001 is held and approved.
+        FreshDb(Rows, InstEnt & "('002','21','2001','Y',NULL,NULL,NULL)")
         Expect(status, codes, Key("FnKeyFieldValdtion", scr, op, inst, newAcct))
     End Sub
 
-    ' A held account does not hide a failed branch (002 is not open to the operating branch).
-    <Theory>
-    <InlineData("LS14", "M", "", "1002", "-1", "")>
-    <InlineData("LS11", "N", "BrID=002|PrdID=21|AcctID=2001", "", "0", "V012")>
-    Public Sub RenewalScreensNeedAnApprovedAccount(ByVal scr As String, ByVal op As String, ByVal inst As String, ByVal newAcct As String, ByVal status As String, ByVal codes As String)
-        FreshDb(Rows, InstEnt & "('001','L01','1001','Y',NULL,NULL,NULL),('002','21','2001','Y',NULL,NULL,NULL)")
-        Expect(status, codes, Key("FnKeyFieldValdtion", scr, op, inst, newAcct))
+    <Fact>
+    Public Sub RenewalScreensNeedAnApprovedAccount()
+        FreshDb(Rows, InstEnt & "('001','L01','1001','Y',NULL,NULL,NULL)")
+        Expect("-1", "", Key("FnKeyFieldValdtion", "LS14", "M", "", "1002"))
     End Sub
 
     <Fact>
