@@ -69,6 +69,7 @@ Public Class BL_AcctCreation
         Try
             ' "-1" means no failure yet; any failed check sets "0".
             strLclRet(0) = "-1"
+            strErrMsg = ""
             'Conver the XML string to a dataset.
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
 
@@ -224,6 +225,7 @@ Public Class BL_AcctCreation
     Public Function FnKeyFieldValdtion1(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
             'Conver the XML string to a dataset.
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
 
@@ -251,11 +253,12 @@ Public Class BL_AcctCreation
             End If
 
 
-            ' Only operation N gets an account-ID rule here; other operations get just the
-            ' branch and product checks.
+            ' Only operation N gets an account-ID rule here, the one FnKeyFieldValdtion applies
+            ' on other screens: a blank account ID passes, one given gets V150. Other
+            ' operations get just the branch and product checks.
             If strOPRTN = "N" Then
                 If ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID") = "" Then
-                    If strOPRTN = "N" Then
+                    If strOPRTN <> "N" Then
                         If ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID") <> "" Then
                             'New Account shd be existing loan acc
                             StrtblNm = ("LON_tInstEnt")
@@ -309,6 +312,7 @@ Public Class BL_AcctCreation
 
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
             'Conver the XML string to a dataset.
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
 
@@ -345,7 +349,7 @@ Public Class BL_AcctCreation
             Dim strDtlRet(2) As String
             strDtlRet = objUnAuth.FnFetchFrmUnAuth(strUnqID, strMnuID, strScrMVal, strOprBrID)
 
-            If strLclRet(0) = "-1" Or strLclRet(0) = "6" Then
+            If strDtlRet(0) = "-1" Or strDtlRet(0) = "6" Then
                 If strOPRTN = "NC" Or strOPRTN = "GC" Or strOPRTN = "MC" Then
                     If ds.Tables("LON_tInstEnt").Rows(0).Item("SanctionDt") <> "" Then
                         ' The sanction window applies only when FnChkApproveStatus returned

@@ -393,10 +393,11 @@ Public Class BL_AcctPayOuts
                 objDAL.ScrXmlSchema = _ScrXmlSchema
                 ' A delete passes only when FnPayoutAppChk returns "-1"; any other value adds
                 ' V099.
-                strretval = objDAL.FnPayoutAppChk(datetime, brid, prid, acctid)
-                If strretval <> "-1" Then
+                retval = objDAL.FnPayoutAppChk(datetime, brid, prid, acctid)
+                If retval <> "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V099", "VALIDATION", _
                     objthedll.FNReadResource("V099", strlang, "MSG"), "")
+                    strretval = "0"
                 End If
                 If strretval <> "-1" Then
                     StrRet(0) = "1"
@@ -544,6 +545,8 @@ Public Class BL_AcctPayOuts
             End If
         Catch ex As Exception
             Throw
+        Finally
+            strerrmsg = "<ERRMSG></ERRMSG>"
         End Try
     End Function
     ''' <summary>

@@ -42,6 +42,8 @@ Public Class BL_AcctSchDetl
             Dim dsEV As New DataSet()
             Dim dsEV1 As New DataSet()
             StrRet(0) = "-1"
+            strretval = "-1"
+            strerrmsg = "<ERRMSG></ERRMSG>"
 
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
 
@@ -192,8 +194,6 @@ Public Class BL_AcctSchDetl
                 strretval = objDAL.FnAcctSchAppChk(CtxUsrId, brid, prid, acctid, strrevist)
                 If strretval <> "-1" Then
                     StrRet(0) = "1"
-                Else
-                    StrRet(0) = "-1"
                 End If
                 StrRet(1) = strerrmsg
                 Return StrRet
@@ -247,6 +247,9 @@ Public Class BL_AcctSplSett
     Function FnRecValdtn(ByVal XMLmsg As String) As String()
         Try
             StrRet(0) = "-1"
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             Dim dsOM As New DataSet()
             Dim dsEV As New DataSet()
             Dim dsEV1 As New DataSet()
@@ -278,7 +281,7 @@ Public Class BL_AcctSplSett
                 strretval = "0"
             End If
             If stroprtag = "D" Then
-                strretval = objDAL.FnAcctSplAppChk(CtxUsrId, brid, prid, acctid)
+                If strretval = "-1" Then strretval = objDAL.FnAcctSplAppChk(CtxUsrId, brid, prid, acctid)
                 If strretval <> "-1" Then
                     StrRet(0) = "1"
                 Else

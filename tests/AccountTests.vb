@@ -36,7 +36,11 @@ Public Class AccountTests
         Return root.ToString()
     End Function
 
+    ' The instance that Call1 calls when a test keeps one; a new one per call otherwise.
+    Private Shared Kept As Object
+
     Private Shared Function Call1(ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As String()
+        If Kept IsNot Nothing Then Return CallByName(Kept, fn, CallType.Method, args)
         Return RunWith(Captions, blName, fn, args)
     End Function
 
@@ -81,17 +85,19 @@ Public Class AccountTests
         Expect("-1", "", Key("FnKeyFieldValdtion", "LS14", "M", "", "1002"))
     End Sub
 
-    <Fact>
-    Public Sub KeyFields1PassesOtherOperations()
+    ' Other operations get no account rule; a new entry (N) carries no account ID.
+    <Theory>
+    <InlineData("M", "AcctID=9999")>
+    <InlineData("N", "AcctID=")>
+    Public Sub KeyFields1Passes(ByVal op As String, ByVal inst As String)
         FreshDb(Rows)
-        Expect("-1", "", Key("FnKeyFieldValdtion1", "S1", "M", "AcctID=9999"))
+        Expect("-1", "", Key("FnKeyFieldValdtion1", "S1", op, inst))
     End Sub
 
     <Theory>
     <InlineData("M", "BrID=009", "V012")>
     <InlineData("M", "PrdID=L99", "V009")>
     <InlineData("N", "", "V150")>
-    <InlineData("N", "AcctID=", "V015")>
     Public Sub KeyFields1Failures(ByVal op As String, ByVal inst As String, ByVal codes As String)
         FreshDb(Rows)
         Expect("0", codes, Key("FnKeyFieldValdtion1", "S1", op, inst))
@@ -144,14 +150,16 @@ Public Class AccountTests
         Expect("0", "V013", Rec("S1", "", "AddressHdn="))
     End Sub
 
-    ' The sanction window applies only to a record awaiting approval; a variance other than
-    ' Lsthan/Grthan is not bounded; JL checks neither value date, repayment start nor applied amount.
+    ' The sanction window applies only to a record awaiting approval, with no entry of it waiting
+    ' for authorisation; a variance other than Lsthan/Grthan is not bounded; JL checks neither value
+    ' date, repayment start nor applied amount.
     <Theory>
     <InlineData("S1", "Y", "SanctionDt=01/04/2026")>
+    <InlineData("S1", "N", "SanctionDt=01/04/2026", "INSERT INTO FRW_tUnAuth VALUES ('LON01','001|L01|1001','001','U2')")>
     <InlineData("S1", "N", "IntVariance=X|IntVarRate=9")>
     <InlineData("S4", "N", "ValueDt=|RepayStDt=01/01/2020|AppliedAmt=1")>
-    Public Sub AccountRecordRulesThatPass(ByVal scr As String, ByVal approved As String, ByVal inst As String)
-        FreshDb(Rows, InstEnt & $"('001','L01','1001','{approved}',NULL,NULL,NULL)")
+    Public Sub AccountRecordRulesThatPass(ByVal scr As String, ByVal approved As String, ByVal inst As String, Optional ByVal unAuth As String = "")
+        FreshDb(Rows, InstEnt & $"('001','L01','1001','{approved}',NULL,NULL,NULL)", unAuth)
         Assert.Equal("-1", Rec(scr, inst)(0))
     End Sub
 
@@ -217,6 +225,18 @@ Public Class AccountTests
     Public Sub DeleteNeedsAnUnapprovedRecord(ByVal bl As String, ByVal table As String, ByVal approved As String, ByVal status As String)
         FreshDb(Rows, InstEnt & "('001','L01','1001','Y','2031-12-01',NULL,NULL)", $"UPDATE {table} SET IsApproved = '{approved}'")
         Assert.Equal(status, Sch(bl, "D", "")(0))
+    End Sub
+
+    ' A delete whose branch (002, not open to the operating branch) failed stays failed when the
+    ' approval check passes.
+    <Theory>
+    <InlineData("BL_AcctSchDetl", "0")>
+    <InlineData("BL_AcctSplSett", "1")>
+    <InlineData("BL_AcctPayOuts", "1")>
+    Public Sub DeleteKeepsAnEarlierFailure(ByVal bl As String, ByVal status As String)
+        FreshDb(Rows, "INSERT INTO LON_tAcctSchDetl VALUES ('002','21','2001','R1','N');INSERT INTO LON_tAcctSplSett VALUES ('002','21','2001','N');" &
+            "INSERT INTO SAM_tAcctPayOuts VALUES ('P2','002','21','2001','N')")
+        Expect(status, "V012", If(bl = "BL_AcctPayOuts", Pay("D", "BrID=002|PayOutID=P2", ""), Sch(bl, "D", "BrID=002|PrdID=21|AcctID=2001")))
     End Sub
 
     <Fact>
@@ -326,5 +346,27 @@ Public Class AccountTests
     Public Sub OtherBanksAccountIsNotLookedUp()
         FreshDb(Rows)
         Assert.Equal("-1", PayRow("IsOwnBank=N|PayOutAcctID=X9")(0))
+    End Sub
+
+    ' One instance, two calls: after a failed check the next good record passes with no messages.
+    <Theory>
+    <InlineData("BL_AcctCreation", "FnKeyFieldValdtion", "AcctID=9999")>
+    <InlineData("BL_AcctCreation", "FnKeyFieldValdtion1", "BrID=009")>
+    <InlineData("BL_AcctCreation", "FnRecValdtn", "SectorCode=XX")>
+    <InlineData("BL_AcctSchDetl", "FnRecValdtn", "RevID=R9")>
+    <InlineData("BL_AcctSplSett", "FnRecValdtn", "BrID=009")>
+    <InlineData("BL_AcctPayOuts", "FnRecValdn", "PayOutBrID=009")>
+    Public Sub ASecondCallStartsAfresh(ByVal bl As String, ByVal fn As String, ByVal bad As String)
+        FreshDb(Rows, InstEnt & "('001','L01','1001','Y','2031-12-01',NULL,NULL)")
+        Kept = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_AcctCreation).Assembly.GetType("WELNONO.BL_LOANS." & bl))
+        Kept.ScrXmlCaption = Captions
+        Try
+            Dim one As Func(Of String, String()) = Function(f) If(bl = "BL_AcctPayOuts", PayRow(f), If(bl <> "BL_AcctCreation", Sch(bl, "MC", f),
+                If(fn = "FnRecValdtn", Rec("S1", f), Key(fn, "S1", "M", f))))
+            Assert.NotEqual("-1", one(bad)(0))
+            Expect("-1", "", one(""))
+        Finally
+            Kept = Nothing
+        End Try
     End Sub
 End Class
