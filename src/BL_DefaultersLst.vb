@@ -112,6 +112,7 @@ Public Class BL_DefaultersLst
             ' --------------------------------- dependent Field Validation End ----------------------------------------------------------
         Catch ex As Exception
             Dim strErrorDesc As String = Err.Description
+            Throw
         End Try
 
     End Function
@@ -229,7 +230,7 @@ Public Class BL_DefaultersLst
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrRet
         Catch
-            ' Unlike FnRecValdtn, this function passes exceptions on to the caller.
+            ' Like FnRecValdtn, this function passes exceptions on to the caller.
             Throw
         End Try
     End Function

@@ -142,6 +142,7 @@ Public Class BL_DocMst
 
         Catch ex As Exception
             Dim strErrorDesc As String = Err.Description
+            Throw
         End Try
 
     End Function

@@ -139,13 +139,14 @@ Public Class BL_InPrincipal
         Catch ex As Exception
 
             Dim strEx As String = Err.Description
+            Throw
         Finally
         End Try
     End Function
 
     ''' <summary>
-    ''' Checks the other bank and other branch ids. strRet(0) is always "-1" here, so failures
-    ''' appear only as messages in strRet(1).
+    ''' Checks the other bank and other branch ids. strRet(0) is "0" when one fails, with its
+    ''' message in strRet(1), and "-1" otherwise.
     ''' </summary>
     Public Function FnRecordValidation(ByVal strunqid As String, ByVal strxml As String) As String()
         Try
@@ -180,6 +181,7 @@ Public Class BL_InPrincipal
             If strOBnkID <> "" Then
                 strMsg = objDAL.FuncIsValidOBnkID(strunqid, strOBnkID)
                 If strMsg(0) = "0" Then
+                    strRet(0) = "0"
                     StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtblNM, strFldNM)
                     strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
                     strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
@@ -191,6 +193,7 @@ Public Class BL_InPrincipal
             If strOBrID <> "" Then
                 strMsg = objDAL.FuncIsValidOBBranches(strunqid, strOBrID)
                 If strMsg(0) = "0" Then
+                    strRet(0) = "0"
                     ' The caption comes from the OBrID field, so the message names the branch
                     ' field, not the bank field.
                     StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtblNM, strtblNOD)
@@ -200,7 +203,7 @@ Public Class BL_InPrincipal
                 End If
 
             End If
-            strRet(0) = "-1"
+            If strRet(0) <> "0" Then strRet(0) = "-1"
             strRet(1) = strerrmsg
             strRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
             Return strRet

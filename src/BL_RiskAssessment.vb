@@ -172,6 +172,7 @@ Public Class BL_RiskAssessment
 
         Catch ex As Exception
             Dim errDesc As String = Err.Description
+            Throw
         End Try
 
     End Function
@@ -205,6 +206,7 @@ Public Class BL_RiskAssessment
             If strOBnkID <> "" Then
                 StrLcRet = objDAL.FuncIsValidOBnkID(strunqid, strOBnkID)
                 If StrLcRet(0) = "0" Then
+                    StrRet(0) = "0"
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtbl, strOBnkFldNm)
                     strerrmsg1 = objthedll.FNReadResource("V002", strLang, "MSG")
                     strret1 = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
@@ -215,6 +217,7 @@ Public Class BL_RiskAssessment
             If strOBrID <> "" Then
                 StrLcRet = objDAL.FuncIsValidOBBranches(strunqid, strOBrID)
                 If StrLcRet(0) = "0" Then
+                    StrRet(0) = "0"
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtbl, strOBrFldNm)
                     strerrmsg1 = objthedll.FNReadResource("V002", strLang, "MSG")
                     strret1 = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
@@ -222,9 +225,9 @@ Public Class BL_RiskAssessment
                 End If
             End If
 
-            ' Slot 0 is "-1" even when a check failed; failures show only as V002 entries in the
-            ' returned XML.
-            StrRet(0) = "-1"
+            ' Slot 0 is "0" when a check failed (its V002 entries are in the returned XML), "-1"
+            ' otherwise.
+            If StrRet(0) <> "0" Then StrRet(0) = "-1"
             StrRet(1) = strerrmsg
 
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, xmlds, strerrmsg)

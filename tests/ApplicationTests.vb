@@ -80,8 +80,8 @@ Public Class ApplicationTests
         Assert.Equal(codes1, Codes(result))
     End Sub
 
-    ' The other bank and its branch are checked when given; a failure is a V002 message, the
-    ' status stays "-1".
+    ' The other bank and its branch are checked when given; a failure is a V002 message and status
+    ' "0".
     Public Shared ReadOnly OtherBankCases As IEnumerable(Of Object()) =
         From bl In {"BL_InPrincipal", "BL_RiskAssessment"}, c In New Object()() {
             New Object() {"B01", "OB1", ""},
@@ -94,9 +94,19 @@ Public Class ApplicationTests
     Public Sub RecordValidationChecksTheOtherBank(ByVal blName As String, ByVal obnk As String, ByVal obr As String, ByVal text As String)
         FreshDb(Rows)
         Dim result() As String = Call1(blName, "FnRecordValidation", "U1", Msg("M", Inst("001", "L01", "2001", obnk, obr)))
-        Assert.Equal("-1", result(0))
+        Assert.Equal(If(text = "", "-1", "0"), result(0))
         Assert.Equal(If(text = "", "", "V002"), Codes(result))
         If text <> "" Then Assert.Contains(text, result(1))
+    End Sub
+
+    ' A message without the screen's record is an error passed on to the caller, not Nothing.
+    <Theory>
+    <InlineData("BL_InPrincipal", "FnKeyFieldValdtion")>
+    <InlineData("BL_DefaultersLst", "FnRecValdtn")>
+    <InlineData("BL_DocMst", "FnRecValdtn")>
+    Public Sub MissingRecordThrows(ByVal blName As String, ByVal fn As String)
+        FreshDb(Rows)
+        Assert.ThrowsAny(Of Exception)(Function() Call1(blName, fn, "U1", Screen()))
     End Sub
 
     <Theory, MemberData(NameOf(InstScreens))>
