@@ -50,7 +50,7 @@ Public Class BL_AstEnt
                 IntChkbound = objDAL.FnChkDesc(strunqid, AssetDesc, StrOperationTag)
                 If IntChkbound = "1" Then
                     StrMsgParam = FnReadCaption(ScrXmlCaption, "LON_tAssetClass", "AssetDesc")
-                    strerrmsg1 = objthedll.FNReadResource("V023", "en-US", "MSG")
+                    strerrmsg1 = objthedll.FNReadResource("V023", StrBrwLang, "MSG")
                     Dim strMsg = FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strMsg, "")
                     StrLclRet(1) = strerrmsg
@@ -78,6 +78,7 @@ Public Class BL_AstEnt
         Catch ex As Exception
             Dim StrErr As String
             StrErr = Err.Description
+            Throw
         End Try
     End Function
 

@@ -48,6 +48,7 @@ Public Class BL_CollDetl
         Dim LoginBrID, mnuID As Object
         Dim StrMsgText As String
         Try
+            strretval = "-1"
             dsOM = New DataSet
             strTemp = New DataSet
             Dim StrRet1(2) As String
@@ -205,10 +206,10 @@ Public Class BL_CollDetl
                     Return StrRet
                 Else
                     ' On success the result from FnSecTypeChk is returned as is, so element 0 is
-                    ' "-1".
+                    ' "-1". A delete goes on to its own check below.
                     StrRet(1) = StrRet1(1)
                     StrRet(0) = StrRet1(0)
-                    Return StrRet
+                    If CountrollbackIDchk <> "D" Then Return StrRet
                 End If
             ElseIf dtCollateralDetl <> "" Then
                 retval = objDAL.FnKeyfldExist(usrID, dtCollateralDetl)

@@ -83,6 +83,7 @@ Public Class BL_Effectivedate_UPD
 
         Catch ex As Exception
             Dim strErrorDesc As String = Err.Description
+            Throw
         End Try
     End Function
     REM ****************************************************************************************
@@ -118,6 +119,7 @@ Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As
 
         Catch ex As Exception
             Dim strErrorDesc As String = Err.Description
+            Throw
         End Try
     End Function
 	REM ****************************************************************************************
@@ -158,6 +160,7 @@ Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As
 
         Catch ex As Exception
             Dim strErrorDesc As String = Err.Description
+            Throw
         End Try
     End Function
 	

@@ -33,8 +33,8 @@ Public Class BL_FAM_AMC
     Dim str As String
 #Region "Public Functions"
     ''' <summary>
-    ''' Reads the first SAM_tERT row. When parsing succeeds, the status is always "-1". On an
-    ''' exception the function returns Nothing.
+    ''' Reads the first SAM_tERT row. When parsing succeeds, the status is always "-1". An
+    ''' exception is passed on to the caller.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
@@ -49,6 +49,7 @@ Public Class BL_FAM_AMC
             FnRecValdtn = StrRet
         Catch ex As Exception
             Dim strEx As String = Err.Description
+            Throw
         Finally
         End Try
     End Function
@@ -75,6 +76,7 @@ Public Class BL_FAM_AMC
             FnRecValdtn1 = StrRet
         Catch ex As Exception
             Dim strEx As String = Err.Description
+            Throw
         Finally
         End Try
     End Function

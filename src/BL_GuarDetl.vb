@@ -57,13 +57,14 @@ Public Class BL_GuarDetl
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String, Optional ByVal strparentmnuid As String = "") As String()
 
         Try
+            strretval = "-1"
             dsOM = New DataSet
             ' Parses the request into dsOM and fills ColnEntVar with the environment values.
             ' ScrXmlSchema and ScrXmlCaption must be set before this call.
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
 
             ' Only the first row of each table is read. A missing table or row throws, and the
-            ' Catch below then makes the function return Nothing.
+            ' Catch below passes the exception on to the caller.
             strGrrID = dsOM.Tables("LON_tGuarDetl").Rows(0).Item("GuarID")
             strBrid = dsOM.Tables("LON_tGuarAcctLink").Rows(0).Item("BrID")
             strprdid = dsOM.Tables("LON_tGuarAcctLink").Rows(0).Item("PrdId")
@@ -155,6 +156,7 @@ Public Class BL_GuarDetl
         Catch ex As Exception
             ' To raise the Error occured while running.
             Dim strEx As String = Err.Description
+            Throw
         Finally
         End Try
     End Function

@@ -58,7 +58,7 @@ Public Class BL_InsMst
                 LintRes = objDAL.FnChkName(strunqid, LstrDscr, Lstroprtntag)
                 If LintRes = "1" Then
                     StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "LON_tInsHead", "InsCatg")
-                    strerrmsg1 = objthedll.FNReadResource("V023", "en-US", "MSG")
+                    strerrmsg1 = objthedll.FNReadResource("V023", Lstrlang, "MSG")
                     Dim strErr As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strErr)
                     StrRet(1) = strerrmsg
@@ -92,6 +92,7 @@ Public Class BL_InsMst
             Return StrRet
         Catch ex As Exception
             Dim strerror As String = Err.Description()
+            Throw
 
         End Try
     End Function

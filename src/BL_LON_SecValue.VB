@@ -48,6 +48,7 @@ Public Class BL_LON_SecValue
 
         Catch ex As Exception
             Dim str As String = Err.Description
+            Throw
         End Try
     End Function
 
@@ -70,6 +71,7 @@ Public Class BL_LON_SecValue
 
         Catch ex As Exception
             Dim str As String = Err.Description
+            Throw
         End Try
     End Function
 

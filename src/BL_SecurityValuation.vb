@@ -20,6 +20,7 @@ Public Class BL_SecurityValuation
 
     Public Function FnRecValdtn(ByVal XMLmsg As String, ByVal strunqid As String) As String()
         Try
+            strretval = "-1"
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Dim strValuationID As Object
@@ -63,6 +64,7 @@ Public Class BL_SecurityValuation
             Return StrRet
         Catch ex As Exception
             Dim strmsg As String = Err.Description
+            Throw
         End Try
     End Function
 #Region "Property"

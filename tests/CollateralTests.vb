@@ -100,9 +100,10 @@ Public Class CollateralTests
     <InlineData("R", "1001", "1")>
     <InlineData("D", "1001", "-1")>
     <InlineData("D", "1002", "1")>
-    Public Sub WithoutSecurityOrIdAuthoriseWarnsAndDeleteNeedsCollateral(ByVal tag As String, ByVal acct As String, ByVal status As String)
+    <InlineData("D", "1002", "1", "S1")>
+    Public Sub WithoutSecurityOrIdAuthoriseWarnsAndDeleteNeedsCollateral(ByVal tag As String, ByVal acct As String, ByVal status As String, Optional ByVal sec As String = "")
         FreshDb(Rows, Masters)
-        Dim result() As String = Go("BL_CollDetl", "FnRecValdtn", Coll(tag, collID:="", acct:=acct))
+        Dim result() As String = Go("BL_CollDetl", "FnRecValdtn", Coll(tag, sec:=sec, collID:="", acct:=acct))
         Assert.Equal(status, result(0))
         Assert.Equal("", Codes(result))
     End Sub
@@ -124,6 +125,42 @@ Public Class CollateralTests
         Dim result() As String = Go("BL_CollDetl", "FnRecValdn", Coll("A", collID:="C9").Replace("CollExists=""Y""", $"CollExists=""{collExists}"""))
         Assert.Equal(status, result(0))
         Assert.Equal(code, Codes(result))
+    End Sub
+
+    ' One instance judges each record afresh: an earlier failure or warning does not stay in the status.
+    <Fact>
+    Public Sub OneInstanceKeepsNoEarlierStatus()
+        FreshDb(Rows, Masters)
+        Dim c As New WELNONO.BL_LOANS.BL_CollDetl With {.ScrXmlCaption = Cap}
+        Assert.Equal("1", c.FnRecValdtn(Coll("A", collID:=""))(0))
+        Assert.Equal("-1", c.FnRecValdtn(Coll("A"))(0))
+        Dim g As New WELNONO.BL_LOANS.BL_GuarDetl With {.ScrXmlCaption = Cap}
+        Assert.Equal("0", g.FnRecValdtn("U1", Guar("001", "L01", "9999"))(0))
+        Assert.Equal("-1", g.FnRecValdtn("U1", Guar("001", "L01", "1001"))(0))
+        Dim v As New WELNONO.BL_LOANS.BL_SecurityValuation
+        Assert.Equal("1", v.FnRecValdtn(Msg("A", "<LON_tSecValuation ValuationID=""VAL1"" BrID=""001"" PrdId=""L01"" AcctID=""9999""/>"), "U1")(0))
+        Assert.Equal("-1", v.FnRecValdtn(Msg("A", "<LON_tSecValuation ValuationID=""VAL1"" BrID=""001"" PrdId=""L01"" AcctID=""1001""/>"), "U1")(0))
+    End Sub
+
+    ' A message without the record's row throws instead of returning Nothing.
+    <Theory>
+    <InlineData("BL_AstEnt", "FnRecValdtn")>
+    <InlineData("BL_Effectivedate_UPD", "FnInsertEffdt")>
+    <InlineData("BL_Effectivedate_UPD", "FnRecValdtn")>
+    <InlineData("BL_Effectivedate_UPD", "FnRecValdtn1")>
+    <InlineData("BL_GuarDetl", "FnRecValdtn")>
+    <InlineData("BL_InsMst", "FnRecValdtn")>
+    <InlineData("BL_SecurityValuation", "FnRecValdtn")>
+    <InlineData("BL_FAM_AMC", "FnRecValdtn")>
+    <InlineData("BL_FAM_AMC", "FnRecValdtn1")>
+    <InlineData("BL_LON_SecValue", "FnRecValdtn")>
+    <InlineData("BL_LON_SecValue", "FnRecValdtn1")>
+    Public Sub RecordMissingFromTheMessageThrows(ByVal blName As String, ByVal fn As String)
+        FreshDb(Rows, Masters)
+        Dim args As New List(Of Object) From {"U1", Screen()}
+        If fn = "FnInsertEffdt" Then args.Add("U1")
+        If blName = "BL_SecurityValuation" Then args.Reverse()
+        Assert.ThrowsAny(Of Exception)(Sub() Go(blName, fn, args.ToArray()))
     End Sub
 
     ' ---- BL_GuarDetl
