@@ -26,6 +26,8 @@ Public Class BL_AdvDetl
     Private objWELNONOGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Public Function FnRecValdtn(ByVal XMLmsg As String, ByVal strunqid As String) As String()
         Try
+            StrLclRet(0) = "-1"
+            strerrmsg = ""
             dsOM = New DataSet()
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             strOPRTN = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
@@ -86,6 +88,7 @@ Public Class BL_AdvDetl
         Catch ex As Exception
             Dim StrErr As String
             StrErr = Err.Description
+            Throw
         End Try
     End Function
     Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
@@ -99,6 +102,7 @@ Public Class BL_AdvDetl
             Dim strmsg As String
             Dim strLang As String
             Dim Strary(2), arrStr(2) As String
+            strerrmsg = ""
             dsParams = New DataSet
             objXMLMsg.FuncGetXMLString(strxml, colnt, dsParams, strerrmsg, _ScrXmlSchema)
             strLang = objWELNONOGEN.FnRtnEntColValue(colnt, "evUsrBrwLang")

@@ -30,6 +30,9 @@ Public Class BL_ChgAccStatus
         Try
             Dim blnValidBrId As Boolean
             Dim dstemp As New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             dsOM = New DataSet
             'Retrive the structure of the xml file view the schema 
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
@@ -119,6 +122,7 @@ Public Class BL_ChgAccStatus
         Catch ex As Exception
             Dim StrErr As String
             StrErr = Err.Description
+            Throw
         End Try
     End Function
 

@@ -24,6 +24,8 @@ Public Class BL_ChrgsEntity
         Try
             IntResult = -1
             StrLclRet(0) = "-1"
+            StrLclRet(1) = ""
+            strerrmsg = ""
             Dim ChargeId, ChargeName As Object
             Dim intkeyexist As Integer
             Dim StrLang, StrOperationTag As String
@@ -45,6 +47,7 @@ Public Class BL_ChrgsEntity
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                     StrLclRet(1) = strerrmsg
                     StrLclRet(0) = 0
+                    intkeyexist = "0"
                 End If
             End If
             If ChargeName <> "" Then
@@ -70,6 +73,7 @@ Public Class BL_ChrgsEntity
         Catch ex As Exception
             Dim StrErr As String
             StrErr = Err.Description
+            Throw
         End Try
     End Function
 

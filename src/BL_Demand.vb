@@ -78,6 +78,9 @@ Public Class BL_Demand
         Try
 
 
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             dsOM = New DataSet
             Dim Demandhdrid As Object
             Dim dsscrflds As New DataSet
@@ -149,7 +152,7 @@ Public Class BL_Demand
             End If
 
 
-            If Not (strmode = "N") Or Not (strmode = "NC") Then
+            If Not (strmode = "N") And Not (strmode = "NC") Then
                 REM        IF PASSES GOOFING-GOOFING if condition added for goofing
                 StrLclRet = objDAL.FnchkFlds(strunqid, strscrid, Brid, prdid, acctid, Demandhdrid)
                 ' On status 1, FnchkFlds' own message replaces slot 1, discarding text gathered
@@ -190,6 +193,7 @@ Public Class BL_Demand
 
         Catch ex As Exception
             Dim strErrorDesc As String = Err.Description
+            Throw
         End Try
     End Function
 

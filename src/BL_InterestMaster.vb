@@ -35,6 +35,7 @@ Public Class BL_InterestMaster
             ' StrRet is a field, so every call returns the same array and overwrites the previous
             ' result's contents.
             StrRet(0) = "-1"
+            strerrmsg = ""
             dsOM = New DataSet
             dshdr = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
@@ -81,8 +82,7 @@ Public Class BL_InterestMaster
                     StrRet(0) = "-1"
                 End If
             End If
-            ' Each check assigns StrRet(0) again, so a "-1" set here replaces a "0" from the code
-            ' check. The code check's message stays in strerrmsg.
+            ' A recorded description fails NC and GC; it leaves the code check's status as it is.
             LintRes = objDAL.FnDescrExist(strunqid, strscrid, Descr)
             If LintRes = "-1" Then
                 ' Unlike the code check, tag N is not rejected here.
@@ -94,8 +94,6 @@ Public Class BL_InterestMaster
                     strerr = objTheDll.FNReadResource("V023", Lstrlang, "MSG")
                     strerr1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerr)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strerr1)
-                Else
-                    StrRet(0) = "-1"
                 End If
             End If
             ' Sequence order is checked only for NC, MC and GC.

@@ -51,6 +51,9 @@ Public Class BL_ManualLoanDemand
 
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             dsOM = New DataSet
             Dim objrecord As Object
             Dim dsValues As New DataSet
@@ -143,6 +146,7 @@ Public Class BL_ManualLoanDemand
 
         Catch ex As Exception
             Dim str As String = Err.Description
+            Throw
         End Try
     End Function
 

@@ -47,6 +47,7 @@ Public Class BL_Mult_DEP_Approval
             Return StrRet
         Catch ex As Exception
             Dim StrFuncode As String = Err.Description
+            Throw
         Finally
         End Try
     End Function

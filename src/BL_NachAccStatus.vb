@@ -44,6 +44,9 @@ Public Class BL_NachAccStatus
         Try
             Dim validbr As Boolean
             Dim NewDs As DataSet = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             dsOM = New DataSet
             Dim dstemp As DataSet
 
@@ -111,6 +114,7 @@ Public Class BL_NachAccStatus
             Return StrRet
         Catch ex As Exception
             Dim StrFuncode As String = Err.Description
+            Throw
         Finally
         End Try
     End Function

@@ -36,6 +36,8 @@ Public Class BL_SplRateEnt
             IntResult = -1
             StrLclRet(0) = "-1"
             intretval = "-1"
+            StrRet(1) = ""
+            strerrmsg = ""
             Dim ChkDesc As Integer = -1
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
@@ -57,6 +59,7 @@ Public Class BL_SplRateEnt
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strtempmsg)
                     StrRet(1) = strerrmsg
                     StrRet(0) = 0
+                    intretval = "0"
                 End If
             End If
             If strSpecialRateName <> "" Then
@@ -103,6 +106,7 @@ Public Class BL_SplRateEnt
             Return StrRet
         Catch ex As Exception
             Dim strmsg As String = Err.Description
+            Throw
         End Try
     End Function
 

@@ -23,8 +23,8 @@ Public Class DemandRateStatusTests
         Return RunWith(Cap, blName, fn, args)
     End Function
 
-    Private Shared Function Demand(ByVal blName As String, ByVal br As String, ByVal prd As String, ByVal acct As String, Optional ByVal dt As String = "2026-12-15") As String()
-        Return Exec(blName, "FnRecValdtn", "U1", Msg("A", "CLERK", $"<LON_tDemandHdr DemandHdrID=""D1"" BrID=""{br}"" PrdID=""{prd}"" AcctID=""{acct}"" BusnDt=""{dt}""/>"))
+    Private Shared Function Demand(ByVal blName As String, ByVal br As String, ByVal prd As String, ByVal acct As String, Optional ByVal dt As String = "2026-12-15", Optional ByVal tag As String = "A") As String()
+        Return Exec(blName, "FnRecValdtn", "U1", Msg(tag, "CLERK", $"<LON_tDemandHdr DemandHdrID=""D1"" BrID=""{br}"" PrdID=""{prd}"" AcctID=""{acct}"" BusnDt=""{dt}""/>"))
     End Function
 
     ' ---- BL_Demand ----
@@ -48,6 +48,15 @@ Public Class DemandRateStatusTests
         Assert.Equal("0", result(0))
         Assert.Contains(text, result(1))
         Assert.All(Codes(result).Split(","c), Sub(c) Assert.Equal("V025", c))
+    End Sub
+
+    <Fact>
+    Public Sub NewDemandHeaderIsNotLookedUp()
+        ' A new record (NC) skips the demand header check, so its id gets no V025.
+        FreshDb(Rows)
+        Dim result() As String = Demand("BL_Demand", "001", "L01", "1001", tag:="NC")
+        Assert.Equal("-1", result(0))
+        Assert.Equal("", Codes(result))
     End Sub
 
     <Fact>
@@ -116,7 +125,7 @@ Public Class DemandRateStatusTests
     <InlineData("NC", "C02", "Late fee", "-1", "")>
     <InlineData("NC", "C02", "Processing fee", "0", "V023")>
     <InlineData("M", "C01", "Processing fee", "1", "")>
-    <InlineData("M", "C09", "Late fee", "-1", "V002")>
+    <InlineData("M", "C09", "Late fee", "0", "V002")>
     Public Sub ChargeEntity(ByVal tag As String, ByVal id As String, ByVal name As String, ByVal status As String, ByVal codes As String)
         FreshDb(Rows)
         Dim result() As String = Exec("BL_ChrgsEntity", "FnRecValdtn", "U1", Msg(tag, "CLERK", $"<SAM_tChargeEntity ChargeId=""{id}"" ChargeName=""{name}""/>"))
@@ -130,6 +139,7 @@ Public Class DemandRateStatusTests
     <InlineData("NC", "S02", "Senior rate", "S09", "0", "V002")>
     <InlineData("NC", "S02", "Staff rate", "", "0", "V023")>
     <InlineData("M", "S01", "Staff rate", "", "1", "")>
+    <InlineData("M", "S09", "Senior rate", "", "0", "V002")>
     Public Sub SpecialRate(ByVal tag As String, ByVal id As String, ByVal name As String, ByVal high As String, ByVal status As String, ByVal codes As String)
         FreshDb(Rows)
         Dim result() As String = Exec("BL_SplRateEnt", "FnRecValdtn", "U1", Msg(tag, "CLERK", $"<SAM_tSplRateMst SplRateID=""{id}"" SplRateName=""{name}"" HighLevel=""{high}""/>"))
@@ -146,10 +156,10 @@ Public Class DemandRateStatusTests
     <InlineData("NC", "I02", "Floating rate", "1", "0", "V054")>
     <InlineData("M", "I01", "Base rate", "1", "-1", "")>
     <InlineData("M", "I09", "Floating rate", "2", "0", "V002")>
-    <InlineData("M", "I09", "Base rate", "2", "-1", "V002")>
+    <InlineData("M", "I09", "Base rate", "2", "0", "V002")>
     <InlineData("MC", "I01", "Base rate", "1", "-1", "")>
     Public Sub InterestMaster(ByVal tag As String, ByVal code As String, ByVal descr As String, ByVal seq As String, ByVal status As String, ByVal codes As String)
-        ' The last "M" case: a recorded description resets the status of a failed code check.
+        ' The last "M" case: a recorded description keeps the status of a failed code check.
         FreshDb(Rows)
         Dim result() As String = Exec("BL_InterestMaster", "FnRecValdtn", Msg(tag, "CLERK", $"<SAM_tInterestMaster CODE=""{code}"" DESCR=""{descr}"" SEQORDER=""{seq}""/>"))
         Assert.Equal(status, result(0))
@@ -258,5 +268,55 @@ Public Class DemandRateStatusTests
         Dim result() As String = Exec("BL_AdvDetl", "FnChkExists", "U1", Msg("NC", "CLERK", $"<SAM_tAdvDetl BrID=""{br}"" AdvID=""{adv}""/>"))
         Assert.Equal(status, result(0))
         Assert.Equal(codes, TestDb.Codes(result))
+    End Sub
+
+    ' ---- One instance, calls in turn ----
+
+    ' Calls fn on the instance bl with the message xml, user U1 and job role CLERK.
+    Private Shared Function CallOn(ByVal bl As Object, ByVal fn As String, ByVal xml As String) As String()
+        Return CallByName(bl, fn, CallType.Method, bl.GetType().GetMethod(fn).GetParameters().Select(
+            Function(p) CObj(If(p.Name.ToLower().Contains("xml"), xml, If(p.Name = "struserrole", "CLERK", "U1")))).ToArray())
+    End Function
+
+    Private Shared Function NewBL(ByVal blName As String) As Object
+        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_Demand).Assembly.GetTypes().First(Function(t) t.Name = blName))
+        bl.ScrXmlCaption = Cap
+        Return bl
+    End Function
+
+    <Theory>
+    <InlineData("BL_Demand", "FnRecValdtn", "A", "<LON_tDemandHdr DemandHdrID=""D1"" BrID=""001"" PrdID=""{0}"" AcctID=""1001"" BusnDt=""2026-12-15""/>", "L99", "L01", "V025")>
+    <InlineData("BL_ManualLoanDemand", "FnRecValdtn", "A", "<LON_tDemandHdr DemandHdrID=""D1"" BrID=""001"" PrdID=""{0}"" AcctID=""1001"" BusnDt=""2026-12-15""/>", "L99", "L01", "")>
+    <InlineData("BL_ChgAccStatus", "FnRecValdtn", "M", "<LON_tInstEnt BrID=""001"" PrdId=""L01"" AcctID=""{0}""/>", "9999", "1002", "")>
+    <InlineData("BL_Nparegular", "FnRecValdtn", "M", "<Lon_tNachmandate BrID=""001"" PrdID=""{0}"" AcctID=""1001"" Uniqueid=""1001""/>", "L99", "L01", "")>
+    <InlineData("BL_NachAccStatus", "FnRecValdtn", "M", "<Lon_tNachmandate BrID=""001"" PrdID="""" AcctID=""1001"" Uniqueid=""{0}""/>", "UMRN9", "UMRN1", "")>
+    <InlineData("BL_AdvDetl", "FnRecValdtn", "M", "<SAM_tAdvDetl BrID=""001"" AdvID=""{0}""/>", "A09", "A01", "")>
+    <InlineData("BL_AdvDetl", "FnChkExists", "NC", "<SAM_tAdvDetl BrID=""001"" AdvID=""{0}""/>", "A01", "A02", "")>
+    <InlineData("BL_ChrgsEntity", "FnRecValdtn", "NC", "<SAM_tChargeEntity ChargeId=""C02"" ChargeName=""{0}""/>", "Processing fee", "Late fee", "")>
+    <InlineData("BL_SplRateEnt", "FnRecValdtn", "NC", "<SAM_tSplRateMst SplRateID=""S02"" SplRateName=""{0}"" HighLevel=""""/>", "Staff rate", "Senior rate", "")>
+    <InlineData("BL_InterestMaster", "FnRecValdtn", "NC", "<SAM_tInterestMaster CODE=""I02"" DESCR=""{0}"" SEQORDER=""2""/>", "Base rate", "Floating rate", "")>
+    Public Sub ASecondCallIsJudgedOnItsOwnRecord(ByVal blName As String, ByVal fn As String, ByVal tag As String, ByVal row As String, ByVal bad As String, ByVal good As String, ByVal codes As String)
+        ' A failed record first, then a valid one on the same instance: no status or message carries over.
+        FreshDb(Rows, "INSERT INTO LON_tAcctMst VALUES ('001','L01','1002')")
+        Dim bl As Object = NewBL(blName)
+        Assert.Equal("0", CallOn(bl, fn, Msg(tag, "CLERK", String.Format(row, bad)))(0))
+        Dim result() As String = CallOn(bl, fn, Msg(tag, "CLERK", String.Format(row, good)))
+        Assert.Equal("-1", result(0))
+        Assert.Equal(codes, TestDb.Codes(result))
+    End Sub
+
+    <Theory>
+    <InlineData("BL_Demand")>
+    <InlineData("BL_ManualLoanDemand")>
+    <InlineData("BL_ChgAccStatus")>
+    <InlineData("BL_Nparegular")>
+    <InlineData("BL_NachAccStatus")>
+    <InlineData("BL_AdvDetl")>
+    <InlineData("BL_ChrgsEntity")>
+    <InlineData("BL_SplRateEnt")>
+    Public Sub AMessageWithoutTheRecordThrows(ByVal blName As String)
+        ' The error reaches the caller instead of a result of Nothing.
+        FreshDb(Rows)
+        Assert.ThrowsAny(Of Exception)(Function() CallOn(NewBL(blName), "FnRecValdtn", Msg("M", "CLERK", "")))
     End Sub
 End Class
