@@ -67,6 +67,7 @@ Public Class BL_LetterOfCredit
     Public Function FnKeyFieldValdtion(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
 
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
@@ -134,6 +135,7 @@ Public Class BL_LetterOfCredit
     Public Function FnKeyFieldValdtion1(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
 
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
@@ -207,6 +209,7 @@ Public Class BL_LetterOfCredit
         Try
             ' "-1" is the passing status. Any failed check below sets "0".
             strLclRet(0) = "-1"
+            strErrMsg = ""
 
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
@@ -350,11 +353,10 @@ Public Class BL_LetterOfCredit
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                 End If
 
-                If dsGroupID.Tables(0).Rows(0)(0) = "DL" Or dsGroupID.Tables(0).Rows(0)(0) = "CCR" Then
+                If (dsGroupID.Tables(0).Rows(0)(0) = "DL" Or dsGroupID.Tables(0).Rows(0)(0) = "CCR") AndAlso ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt") <> "" Then
                     GDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("OpeningDt"), Cinfo)
-                    ' SanctionDt is converted here without an emptiness test. Empty text makes
-                    ' Convert.ToDateTime throw FormatException, which the Catch rethrows to the
-                    ' caller instead of adding a message.
+                    ' Only a sanction date that was entered is compared; an empty one is left to
+                    ' the V014 check above.
                     GDDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt"), Cinfo)
                     If DateDiff("d", GDDate, GDate) < 0 Then
                         strLclRet(0) = "0"
@@ -403,10 +405,10 @@ Public Class BL_LetterOfCredit
                     End If
                 End If
                 ' For LOD records not yet approved, the sanction date must not fall before the
-                ' deposit date. SanctionDt is read here without an emptiness test.
+                ' deposit date. An empty SanctionDt is not compared.
                 If strApproveStatus(0) = "-1" Then
                     Dim dsApp As DataSet = objTDll.FnXMLToDS(strApproveStatus(1))
-                    If dsApp.Tables(0).Rows(0)("IsApproved") = "N" Then
+                    If dsApp.Tables(0).Rows(0)("IsApproved") = "N" AndAlso ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt") <> "" Then
                         GDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt"), Cinfo)
                         GDDate = Convert.ToDateTime(StrDepDate, Cinfo)
                         If DateDiff("d", GDDate, GDate) < 0 Then
@@ -420,9 +422,10 @@ Public Class BL_LetterOfCredit
                 End If
             End If
 
-            If dsGroupID.Tables(0).Rows(0)(0) = "DL" Or dsGroupID.Tables(0).Rows(0)(0) = "CCR" Or dsGroupID.Tables(0).Rows(0)(0) = "LOD" Then
-                ' ValueDt and SanctionDt are both required here, since empty text throws
-                ' FormatException. The value date must not fall before the sanction date (V007).
+            If (dsGroupID.Tables(0).Rows(0)(0) = "DL" Or dsGroupID.Tables(0).Rows(0)(0) = "CCR" Or dsGroupID.Tables(0).Rows(0)(0) = "LOD") AndAlso ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt") <> "" Then
+                ' ValueDt is required here, since empty text throws FormatException; an empty
+                ' SanctionDt skips the check. The value date must not fall before the sanction
+                ' date (V007).
                 GDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("ValueDt"), Cinfo)
                 GDDate = Convert.ToDateTime(ds.Tables("LON_tInstEnt").Rows(0)("SanctionDt"), Cinfo)
                 If DateDiff("d", GDDate, GDate) < 0 Then
@@ -481,10 +484,9 @@ Public Class BL_LetterOfCredit
             End If
 
             If dsGroupID.Tables(0).Rows(0)(0) = "DL" Or dsGroupID.Tables(0).Rows(0)(0) = "CCR" Or dsGroupID.Tables(0).Rows(0)(0) = "LOD" Then
-                If ds.Tables("LON_tInstEnt").Rows(0)("LnAmt") <> "" Then
+                If ds.Tables("LON_tInstEnt").Rows(0)("LnAmt") <> "" AndAlso ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt") <> "" Then
                     ' The sanction amount must cover the loan amount: sanction 90000 with loan
-                    ' 100000 fails, and equal amounts pass. CDbl of an empty SanctionAmt throws
-                    ' InvalidCastException.
+                    ' 100000 fails, and equal amounts pass. An empty SanctionAmt is not compared.
                     If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("SanctionAmt")) < CDbl(ds.Tables("LON_tInstEnt").Rows(0)("LnAmt")) Then
                         strLclRet(0) = "0"
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "LnAmt")

@@ -35,8 +35,8 @@ Public Class BL_Letterofcreditentry
     Dim dt As String
 
     ''' <summary>
-    ''' StrRet(0) is "-1" when no check failed and 0 when any check failed. StrRet(1) is set only on
-    ''' a failure and holds the appended messages.
+    ''' StrRet(0) is "-1" when no check failed and 0 when any check failed. StrRet(1) holds this
+    ''' call's appended messages, empty when no check failed.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
 
@@ -51,6 +51,7 @@ Public Class BL_Letterofcreditentry
             Dim blnChk As Boolean
             ' "-1" means nothing has failed yet. Any failing check sets it to "0".
             strRetVal = "-1"
+            strerrmsg = "" : StrRet(1) = ""
 
 
             'building DataSet object
@@ -143,9 +144,9 @@ Public Class BL_Letterofcreditentry
 
             Return StrRet
         Catch ex As Exception
-            ' The exception is caught and not rethrown, so the caller gets Nothing instead of an
-            ' array.
+            ' The exception is passed on to the caller.
             Dim str As String = Err.Description
+            Throw
         End Try
     End Function
 

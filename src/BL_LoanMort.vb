@@ -81,6 +81,7 @@ Public Class BL_LoanMort
             ' "-1" stands until a failing check sets "0". Later steps read this slot to see
             ' whether an earlier check failed.
             strLclRet(0) = "-1"
+            strErrMsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -211,6 +212,7 @@ Public Class BL_LoanMort
     Public Function FnKeyFieldValdtion1(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -237,7 +239,9 @@ Public Class BL_LoanMort
             If strOPRTN = "N" Then
                 If ds.Tables("LON_tInstEnt").Rows(0)("AcctID") = "" Then
                     If strOPRTN = "N" Then
-                        If ds.Tables("LON_tInstEnt").Rows(0)("AcctID") <> "" Then
+                        ' A new entry without an account number passes; V015 follows only an
+                        ' earlier failure.
+                        If ds.Tables("LON_tInstEnt").Rows(0)("AcctID") = "" Then
                             StrtblNm = "LON_tInstEnt"
                             StrFldNm = "AcctID"
                             strBrID = ds.Tables("LON_tInstEnt").Rows(0)("BrID")
@@ -281,6 +285,7 @@ Public Class BL_LoanMort
     Public Function FnRecValdtn(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg)
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -326,10 +331,10 @@ Public Class BL_LoanMort
             Return strRet
 
         Catch ex As Exception
-            ' The error is not rethrown. After an exception the function returns Nothing, so
-            ' callers must handle a Nothing result.
+            ' The error is passed on to the caller.
             Dim errs As String
             errs = Err.Description
+            Throw
         End Try
 
     End Function

@@ -91,6 +91,7 @@ Public Class BL_LoanSarfaesi
             ' Resets the status to -1 (no failure) before any check. Each failed check below sets
             ' it to "0" and none sets it back.
             strLclRet(0) = CStr(-1)
+            strErrMsg = ""
 
             ' The screen tags and the LON_tInstEnt and TBLCONTROL tables read below all come from
             ' this parse of strXml.
@@ -255,6 +256,7 @@ Public Class BL_LoanSarfaesi
     Public Function FnKeyFieldValdtion1(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = CStr(-1)
+            strErrMsg = ""
 
             Call objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
 
@@ -281,16 +283,15 @@ Public Class BL_LoanSarfaesi
                 strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V009", "Validation", objTDll.FNReadResource("V009", strlang, "MSG"), "")
             End If
 
-            ' Only new entries get the account check here. For N the account always fails: V015
-            ' when the account number is empty, V150 when it is filled.
+            ' Only new entries get the account check here. For N an empty account number passes
+            ' (V015 follows only an earlier failure), and a filled one fails with V150.
             If strOPRTN = "N" Then
 
                 If ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID") = "" Then
                     If strOPRTN = "N" Then
 
-                        ' This branch is reached only when the account number is empty, so this
-                        ' test is never true.
-                        If ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID") <> "" Then
+                        ' This branch is reached only when the account number is empty.
+                        If ds.Tables("LON_tInstEnt").Rows(0).Item("AcctID") = "" Then
                             StrtblNm = "LON_tInstEnt"
                             StrFldNm = "AcctID"
                             strBrID = ds.Tables("LON_tInstEnt").Rows(0).Item("BrID")
@@ -337,6 +338,7 @@ Public Class BL_LoanSarfaesi
         Try
 
             strLclRet(0) = CStr(-1)
+            strErrMsg = ""
 
             Call objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
 
@@ -398,9 +400,9 @@ Public Class BL_LoanSarfaesi
             Return strRet
 
         Catch ex As Exception
-            ' Any exception is swallowed here and the function then returns Nothing. Callers must
-            ' check for Nothing before indexing the result.
+            ' Any exception is passed on to the caller.
             Dim StrErr As String = Err.Description
+            Throw
             Exit Try
         End Try
 

@@ -63,6 +63,7 @@ Public Class BL_LoanSuite
             ' The status starts at "-1" (passed) on every call, because these arrays are class
             ' fields reused between calls. Any failed check sets it to "0".
             strLclRet(0) = "-1"
+            strErrMsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -193,6 +194,7 @@ Public Class BL_LoanSuite
     Public Function FnKeyFieldValdtion1(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -217,10 +219,11 @@ Public Class BL_LoanSuite
             ' Only new entries get the account check here. Other operations return after the
             ' branch and product results.
             If strOPRTN = "N" Then
-                ' For a new entry, an empty account ID adds V015 and a filled one adds V150.
+                ' For a new entry, an empty account ID passes (V015 follows only an earlier failure)
+                ' and a filled one adds V150.
                 If ds.Tables("LON_tInstEnt").Rows(0)("AcctID") = "" Then
                     If strOPRTN = "N" Then
-                        If Not ds.Tables("LON_tInstEnt").Rows(0)("AcctID") = "" Then
+                        If ds.Tables("LON_tInstEnt").Rows(0)("AcctID") = "" Then
                             StrtblNm = "LON_tInstEnt" : StrFldNm = "AcctID"
                             strBrID = ds.Tables("LON_tInstEnt").Rows(0)("BrID")
                             strPrdID = ds.Tables("LON_tInstEnt").Rows(0)("PrdID")
@@ -263,6 +266,7 @@ Public Class BL_LoanSuite
     Public Function FnRecValdtn(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
             strLclRet(0) = "-1"
+            strErrMsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -305,6 +309,7 @@ Public Class BL_LoanSuite
             Return strRet
         Catch ex As Exception
             Dim strErrDesc As String = Err.Description
+            Throw
         End Try
     End Function
 
@@ -360,6 +365,8 @@ Public Class BL_LON_CancelLmt
         Try
             Dim VBrIdchk As String
             Dim Ln As String
+            strretval = "-1"
+            strerrmsg = "" : StrRet(1) = ""
 
             ' A fresh DataSet on each call keeps rows from a previous request out of this one.
             dsOM = New DataSet()
@@ -375,6 +382,7 @@ Public Class BL_LON_CancelLmt
                 Dim DSam As New DAL_SAMCommon
                 Dim mnuid As String
                 mnuid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+                Ln = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
                 Dim OprBrid As String
                 OprBrid = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrId")
                 Dim StrtblNm1 As String = "SAM_tERT"
@@ -439,10 +447,10 @@ Public Class BL_LON_CancelLmt
                 End If
             End If
             ' This replaces StrLclRet with the array FnchkFlds returns. When its first element is
-            ' 1, its message overwrites StrRet(1), so earlier validation text in StrRet(1) is
-            ' replaced while strerrmsg still holds it.
+            ' 1 and every validation passed, its message becomes StrRet(1); after a failed
+            ' validation StrRet(1) keeps the validation messages.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
@@ -461,6 +469,7 @@ Public Class BL_LON_CancelLmt
             Return StrRet
         Catch ex As Exception
             Dim strErrDesc As String = Err.Description
+            Throw
         End Try
     End Function
 End Class

@@ -10,7 +10,8 @@ Public Class LetterMortSuitTests
         "INSERT INTO LON_tScrGroup VALUES ('SJ','JL');INSERT INTO LON_tScrGroup VALUES ('SL','LOD');" &
         "INSERT INTO LON_tPrdIntDev VALUES ('L01','Y',1,2);INSERT INTO LON_tLnApplnReg VALUES ('A1','C1','001','L01','');" &
         "INSERT INTO SAM_tCustomer VALUES ('C1','One','001');INSERT INTO LON_tSectorType VALUES ('S1','Agriculture','');" &
-        "INSERT INTO SAM_tDesignation VALUES ('MGR','Manager');INSERT INTO SAM_tEmployee VALUES ('001','E1','MGR')"
+        "INSERT INTO SAM_tDesignation VALUES ('MGR','Manager');INSERT INTO SAM_tEmployee VALUES ('001','E1','MGR');" &
+        "INSERT INTO SAM_tEmployee VALUES ('001','E2','CLK')"
 
     ' A message with the given operation, screen, TBLCONTROL row and rows (business date 2026-12-15).
     Private Shared Function Msg(ByVal op As String, ByVal scr As String, ByVal ctl As String, ByVal ParamArray rows() As String) As String
@@ -57,6 +58,10 @@ Public Class LetterMortSuitTests
     <InlineData("V002", "CusID=C9")>
     <InlineData("V002,V002", "EmpDgnCd=CLK")>
     <InlineData("V002", "SanctionBy=E9")>
+    <InlineData("V002", "EmpDgnCd=CLK", "SanctionBy=E2")>
+    <InlineData("V014", "SanctionDt=")>
+    <InlineData("V014", "SanctionDt=", "OpeningDt=")>
+    <InlineData("V007", "SanctionAmt=", "AppliedAmt=80000")>
     <InlineData("V006", "ExpiryDt=2026-10-01", "OpeningDt=", "RepayStDt=")>
     <InlineData("V006", "ExpiryDt=2026-11-05")>
     <InlineData("V007", "OpeningDt=2026-12-20", "RepayStDt=2026-12-20")>
@@ -114,8 +119,9 @@ Public Class LetterMortSuitTests
     End Sub
 
     ' LOD: the opening date and an unapproved sanction date must not fall before the deposit date
-    ' of the grid's first row (2026-10-25).
+    ' of the grid's first row (2026-10-25); an empty sanction date is V014, not compared.
     <Theory>
+    <InlineData("V014", "SanctionDt=")>
     <InlineData("V005", "OpeningDt=2026-10-24")>
     <InlineData("V005", "SanctionDt=2026-10-24", "ValueDt=2026-10-24", "OpeningDt=")>
     Public Sub LetterOfCreditDepositDate(ByVal code As String, ByVal ParamArray sets() As String)
@@ -198,7 +204,7 @@ Public Class LetterMortSuitTests
     End Sub
 
     ' New entries: other screens refuse an account (V150); LS11, LS14 and LS15 take one, but a
-    ' modify there needs the new account number. FnKeyFieldValdtion1 refuses both forms of N.
+    ' modify there needs the new account number. FnKeyFieldValdtion1 takes N without an account.
     <Theory, MemberData(NameOf(Screens))>
     Public Sub KeyFieldsAccountRules(ByVal bl As String)
         FreshDb(Rows)
@@ -207,7 +213,8 @@ Public Class LetterMortSuitTests
         Assert.Equal("-1", Key(bl, "FnKeyFieldValdtion", "N", "LS14", "001", "L01", "1001")(0))
         Assert.Equal("V015", Codes(Key(bl, "FnKeyFieldValdtion", "M", "LS15", "001", "L01", "1001")))
         Assert.Equal("-1", Key(bl, "FnKeyFieldValdtion", "M", "LS15", "001", "L01", "1001", "1009")(0))
-        Assert.Equal("V015", Codes(Key(bl, "FnKeyFieldValdtion1", "N", "S1", "001", "L01", "")))
+        Assert.Equal("-1", Key(bl, "FnKeyFieldValdtion1", "N", "S1", "001", "L01", "")(0))
+        Assert.Equal("V012,V015", Codes(Key(bl, "FnKeyFieldValdtion1", "N", "S1", "002", "L01", "")))
         Assert.Equal("V150", Codes(Key(bl, "FnKeyFieldValdtion1", "N", "S1", "001", "L01", "1001")))
     End Sub
 
@@ -239,10 +246,44 @@ Public Class LetterMortSuitTests
     <InlineData("001", "L99", "9999", "0", "V002")>
     <InlineData("001", "L01", "9999", "0", "V002")>
     <InlineData("001", "L01", "1002", "1", "V017")>
+    <InlineData("001", "L01", "9998", "0", "V002")>
     Public Sub CancelLimit(ByVal br As String, ByVal prd As String, ByVal acct As String, ByVal status As String, ByVal code As String)
-        FreshDb(Rows, "INSERT INTO SAM_tERT VALUES ('001','L01','1002')")
+        FreshDb(Rows, "INSERT INTO SAM_tERT VALUES ('001','L01','1002')", "INSERT INTO SAM_tERT VALUES ('001','L01','9998')")
         Dim result() As String = Run("BL_LON_CancelLmt", "FnRecValdtn", "U1", Msg("A", "S1", "<TBLCONTROL OprBrId=""001""/>", $"<SAM_tERT BrID=""{br}"" PrdId=""{prd}"" AcctID=""{acct}""/>"))
         Assert.Equal(status, result(0))
         Assert.Equal(code, Codes(result))
+    End Sub
+
+    ' ---- All ----
+
+    ' A message without the record's row: the error reaches the caller, not Nothing.
+    <Theory>
+    <InlineData("BL_Letterofcreditentry", "FnRecValdtn")>
+    <InlineData("BL_LON_CancelLmt", "FnRecValdtn")>
+    <InlineData("BL_LoanSuite", "FnRecValdtn1")>
+    Public Sub MissingRecordThrows(ByVal bl As String, ByVal fn As String)
+        FreshDb(Rows)
+        Assert.ThrowsAny(Of Exception)(Function() Run(bl, fn, "U1", Screen()))
+    End Sub
+
+    ' One instance, a failing record (branch 002) and then a good one: the second answer holds
+    ' neither the first's status nor its messages.
+    <Theory>
+    <InlineData("BL_LON_CancelLmt", "FnRecValdtn", "SAM_tERT")>
+    <InlineData("BL_LoanSuite", "FnKeyFieldValdtion", "LON_tInstEnt")>
+    <InlineData("BL_LoanMort", "FnKeyFieldValdtion1", "LON_tInstEnt")>
+    <InlineData("BL_LoanSarfaesi", "FnKeyFieldValdtion", "LON_tInstEnt")>
+    <InlineData("BL_LetterOfCredit", "FnKeyFieldValdtion", "LON_tLCCreation")>
+    <InlineData("BL_Letterofcreditentry", "FnRecValdtn", "LON_tLCCreation")>
+    Public Sub SecondCallOnOneInstance(ByVal bl As String, ByVal fn As String, ByVal tbl As String)
+        FreshDb(Rows)
+        Dim obj As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = bl))
+        obj.ScrXmlCaption = Caption
+        Dim rec As Func(Of String, String, String) = Function(br, acct) Msg("A", "S1", "<TBLCONTROL OprBrId=""001""/>", $"<{tbl} BrID=""{br}"" OprBrId=""001"" PrdID=""L01"" AcctID=""{acct}""/>")
+        Dim result() As String = CallByName(obj, fn, CallType.Method, "U1", rec("002", "2001"))
+        Assert.Equal("0", result(0))
+        result = CallByName(obj, fn, CallType.Method, "U1", rec("001", "1001"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("", Codes(result))
     End Sub
 End Class
