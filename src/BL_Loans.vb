@@ -24,8 +24,8 @@ Public Class BL_PDCCancel_CCC
     Dim Brid As String
     Dim retval As String
     ''' <summary>
-    ''' strretval, strerrmsg and the other fields live as long as the instance. A "0" or a message
-    ''' from one call is still there on the next call to the same object.
+    ''' strretval, strerrmsg and the other fields live as long as the instance; FnRecValdtn empties
+    ''' strretval, strerrmsg and StrRet(1) first, so a "0" or a message never reaches the next call.
     ''' </summary>
     Dim strretval As String = "-1"
     Dim intretval As Integer
@@ -47,6 +47,9 @@ Public Class BL_PDCCancel_CCC
 
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             ' dsOM and ColnEntVar are used below after being passed here with XMLmsg and
             ' ScrXmlSchema, so ScrXmlSchema is set before this method runs. ScrXmlCaption supplies
             ' the field captions used in the messages.
@@ -148,6 +151,7 @@ Public Class BL_PDCCancel_CCC
 
         Catch ex As Exception
             Dim StrErrDesc As String = Err.Description
+            Throw
         End Try
     End Function
 
@@ -206,6 +210,9 @@ Public Class BL_PDCScreen
 
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Brid = dsOM.Tables("SAM_tPDC").Rows(0)("BrID")
             prdid = dsOM.Tables("SAM_tPDC").Rows(0)("PrdId")
@@ -289,6 +296,7 @@ Public Class BL_PDCScreen
 
         Catch ex As Exception
             Dim StrErrDesc As String = Err.Description
+            Throw
         End Try
     End Function
 
@@ -347,6 +355,9 @@ Public Class BL_PDCScreen_CCC
 
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Brid = dsOM.Tables("SAM_tPDC").Rows(0)("BrID")
             prdid = dsOM.Tables("SAM_tPDC").Rows(0)("PrdId")
@@ -430,6 +441,7 @@ Public Class BL_PDCScreen_CCC
 
         Catch ex As Exception
             Dim StrErrDesc As String = Err.Description
+            Throw
         End Try
     End Function
 

@@ -40,6 +40,9 @@ Public Class BL_PDC
         Dim lang As String
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
 
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
 
@@ -120,6 +123,7 @@ Public Class BL_PDC
             Return StrRet
         Catch ex As Exception
             Dim StrFuncode As String = Err.Description
+            Throw
         Finally
         End Try
     End Function

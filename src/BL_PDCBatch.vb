@@ -61,6 +61,9 @@ Public Class BL_PDCBatch
         Try
 
             dsOM = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             ' Only the first SAM_tPDC row is read and checked.
             Brid = dsOM.Tables("SAM_tPDC").Rows(0).Item("BrID")
@@ -159,6 +162,7 @@ Public Class BL_PDCBatch
 
         Catch Ex As Exception
             str = Err.Description
+            Throw
         End Try
 
     End Function

@@ -16,8 +16,8 @@ Public Class BL_PDCScreen_EMP
     Dim Brid As String
     Dim retval As String
     ''' <summary>
-    ''' Set to "-1" only when the instance is created and only ever set to "0" afterwards. These
-    ''' fields keep their values from one FnRecValdtn call to the next on the same object.
+    ''' Set back to "-1" (with strerrmsg and StrRet(1) emptied) at the start of each FnRecValdtn
+    ''' call and set to "0" by a failed check, so one call's failure never reaches the next.
     ''' </summary>
     Dim strretval As String = "-1"
     Dim intretval As Integer
@@ -50,6 +50,9 @@ Public Class BL_PDCScreen_EMP
         Try
 
             dsOM = New DataSet
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
 
             ' The parse fills dsOM and ColnEntVar using ScrXmlSchema. The record is read from the
             ' first row of SAM_tPDC, and a missing table or row ends in the Catch.
@@ -152,6 +155,7 @@ Public Class BL_PDCScreen_EMP
             Return StrRet
         Catch ex As Exception
             Dim strerr As String = Err.Description
+            Throw
         End Try
     End Function
 

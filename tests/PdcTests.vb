@@ -60,4 +60,24 @@ Public Class PdcTests
         FreshDb(Rows, "INSERT INTO LON_tAcctMst VALUES ('002','L01','2001')", "INSERT INTO SAM_tBrAccess VALUES ('001','LON01','002')")
         Assert.Equal("-1", Check("BL_PDC", "002", "L01", "2001")(0))
     End Sub
+
+    ' A message without the record's row raises the error to the caller instead of answering Nothing.
+    <Theory, MemberData(NameOf(Screens))>
+    Public Sub MessageWithoutTheRecordThrows(ByVal blName As String)
+        FreshDb(Rows)
+        Assert.ThrowsAny(Of Exception)(Function() Run(blName, "FnRecValdtn", "U1", Screen()))
+    End Sub
+
+    ' One instance checks a bad product, then a valid record: the second answer keeps nothing of the first.
+    <Theory, MemberData(NameOf(Screens))>
+    Public Sub SecondRecordOnOneInstanceStartsClean(ByVal blName As String)
+        FreshDb(Rows)
+        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_PDC).Assembly.GetType("WELNONO.BL_LOANS." & blName))
+        bl.ScrXmlCaption = Caption
+        Dim result() As String = bl.FnRecValdtn("U1", Screen("<SAM_tPDC BrID=""001"" PrdId=""L99"" AcctID=""1001""/>"))
+        Assert.Equal("0", result(0))
+        result = bl.FnRecValdtn("U1", Screen("<SAM_tPDC BrID=""001"" PrdId=""L01"" AcctID=""1001""/>"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("", Codes(result))
+    End Sub
 End Class
