@@ -43,6 +43,7 @@ Public Class BL_JLRepayment
         Try
             IntResult = -1 ''To Set The Record Validated Successfully
             StrLclRet(0) = "-1"
+            StrErrMsg = ""
             dsDep = New DataSet
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
             ' The first TBLCONTROL row must hold BOXML. FnBuildHdrXML also reads HdrCnt from that

@@ -62,6 +62,7 @@ Public Class BL_LON_SQFA
 
         Catch ex As Exception
             Dim str As String = Err.Description
+            Throw
         End Try
     End Function
 

@@ -49,9 +49,9 @@ Public Class BL_LoanChqPrint
 
         Catch ex As Exception
 
-            ' The exception is caught and not rethrown, so the caller gets Nothing instead of
-            ' an array.
+            ' The exception is rethrown to the caller.
             Dim str As String = Err.Description
+            Throw
 
 
         End Try

@@ -36,7 +36,7 @@ Public Class BL_PREMETCALC
     '-----------------------------------------------------------------------
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         ' The message is parsed but no field is checked, so every record that parses gets status
-        ' "-1". A parse exception is caught and Nothing is returned.
+        ' "-1". A parse exception is rethrown.
         Try
 
             dsOM = New DataSet
@@ -47,6 +47,7 @@ Public Class BL_PREMETCALC
             Return StrRet
         Catch ex As Exception
             Dim strerr As String = Err.Description
+            Throw
         End Try
     End Function
 

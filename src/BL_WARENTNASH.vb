@@ -41,11 +41,12 @@ Public Class BL_WARENTNASH
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
 
             ' No rule is checked: once the XML parses, the status is always "-1". An exception is
-            ' swallowed and Nothing is returned.
+            ' rethrown.
             StrRet(0) = "-1"
             Return StrRet
         Catch ex As Exception
             Dim strmsg As String = Err.Description
+            Throw
         End Try
     End Function
 

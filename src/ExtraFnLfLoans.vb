@@ -4,8 +4,8 @@ Imports WELNONO.DAL_Loans
 
 ''' <summary>
 ''' Business checks for a record from the SAM_tERT table. StrRet, strretval, strerrmsg and StrLclRet
-''' are fields, so a second call on the same instance starts from what the first call left, and
-''' strretval stays "0" once any check has failed.
+''' are fields; FnRecValdtn resets the status and messages first, so a second call on the same
+''' instance is judged on its own record.
 ''' </summary>
 Public Class BL_LON_ERT
     Dim IntResult As Integer
@@ -37,13 +37,15 @@ Public Class BL_LON_ERT
 #Region " Public Method  FnRecValdtn "
     ''' <summary>
     ''' Returns a status in element 0 and messages in element 1. Any exception, including a missing
-    ''' table, a missing row or a DBNull in BrID, PrdId or AcctID, is caught and the function
-    ''' returns Nothing.
+    ''' table, a missing row or a DBNull in BrID, PrdId or AcctID, is rethrown to the caller.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Dim str As String
         Dim strLngId As String
         Try
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             dsOM = New DataSet
             ' Parsing uses ScrXmlSchema, and the messages use the captions in ScrXmlCaption, so
             ' set both properties before calling.
@@ -138,8 +140,7 @@ Public Class BL_LON_ERT
             ' checks above are dropped. If it reports 1, its message replaces the accumulated text
             ' in StrRet(1).
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            ' This comparison is numeric, so a text that is not a number in StrLclRet(0) throws
-            ' and is caught.
+            ' This comparison is numeric, so a text that is not a number in StrLclRet(0) throws.
             If StrLclRet(0) = 1 Then
 
                 StrRet(1) = StrLclRet(1)
@@ -166,6 +167,7 @@ Public Class BL_LON_ERT
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -224,7 +226,7 @@ Public Class BL_LON_Insurance
 #Region " Public Method  FnRecValdtn "
     ''' <summary>
     ''' Once the record parses and the first SAM_tERT row is read, the status is always "-1". Any
-    ''' exception gives Nothing.
+    ''' exception is rethrown.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
@@ -239,6 +241,7 @@ Public Class BL_LON_Insurance
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -269,6 +272,7 @@ Public Class BL_LON_Insurance
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -295,7 +299,7 @@ Public Class BL_LON_Insurance
 End Class
 ''' <summary>
 ''' Same checks as BL_LON_ERT, except the record is read from the Lon_tprdchange table. A message
-''' that has only SAM_tERT fails the first row read and returns Nothing.
+''' that has only SAM_tERT fails the first row read and throws.
 ''' </summary>
 Public Class BL_LON_Prdchange
     Dim IntResult As Integer
@@ -327,12 +331,15 @@ Public Class BL_LON_Prdchange
 #Region " Public Method  FnRecValdtn "
     ''' <summary>
     ''' Same contract as BL_LON_ERT.FnRecValdtn: StrRet(0) is "-1", "1" or "0", StrRet(1) holds the
-    ''' messages, and an exception gives Nothing.
+    ''' messages, and an exception is rethrown.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Dim str As String
         Dim strLngId As String
         Try
+            strretval = "-1"
+            strerrmsg = ""
+            StrRet(1) = ""
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Brid = dsOM.Tables("Lon_tprdchange").Rows(0).Item("BrID")
@@ -431,6 +438,7 @@ Public Class BL_LON_Prdchange
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -490,8 +498,8 @@ Public Class BL_LON_Provision
     Dim str As String
 #Region " Public Method  FnRecValdtn "
     ''' <summary>
-    ''' Once the SAM_tERT row is read, the status is always "-1". A parse or row failure gives
-    ''' Nothing.
+    ''' Once the SAM_tERT row is read, the status is always "-1". A parse or row failure is
+    ''' rethrown.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
@@ -505,6 +513,7 @@ Public Class BL_LON_Provision
 
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -533,6 +542,7 @@ Public Class BL_LON_Provision
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -542,7 +552,7 @@ Public Class BL_LON_Provision
 
     ''' <summary>
     ''' Reads the IDs and always reports "-1" because the status is set just before the test. Only
-    ''' an exception changes the outcome, and then it returns Nothing.
+    ''' an exception changes the outcome, and then it is rethrown.
     ''' </summary>
     Public Function FnRecValdtn2(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
@@ -561,6 +571,7 @@ Public Class BL_LON_Provision
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -620,7 +631,7 @@ Public Class BL_LON_SecTDS
     Dim str As String
 #Region " Public Method  FnRecValdtn "
     ''' <summary>
-    ''' Once the SAM_tERT row is read, the status is always "-1". Any exception gives Nothing.
+    ''' Once the SAM_tERT row is read, the status is always "-1". Any exception is rethrown.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
@@ -635,6 +646,7 @@ Public Class BL_LON_SecTDS
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region
@@ -662,6 +674,7 @@ Public Class BL_LON_SecTDS
             Return StrRet
         Catch ex As Exception
             Dim ex1 As String = Err.Description
+            Throw
         End Try
     End Function
 #End Region

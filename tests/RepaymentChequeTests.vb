@@ -71,6 +71,17 @@ Public Class RepaymentChequeTests
         Assert.Equal(code, Codes(result))
     End Sub
 
+    ' A second call on one instance reports its own rows only.
+    <Fact>
+    Public Sub JLRepaymentSecondCallStartsClean()
+        FreshDb(Rows)
+        Dim bl As New WELNONO.BL_LOANS.BL_JLRepayment()
+        Dim msg As String = "<SCREEN><ENTVAR evMnuId=""LON01""/><TBLCONTROL OprBrId=""001"" HdrCnt=""1"" BOXML=""{0}""/></SCREEN>"
+        Assert.Equal("0", bl.FnKeyFieldValdtion("U1", String.Format(msg, SecurityElement.Escape("<BO><LON_tJLRepay BrID=""009"" PrdID=""L01"" AcctID=""1001""/></BO>")), "001")(0))
+        Dim result() As String = bl.FnKeyFieldValdtion("U1", String.Format(msg, SecurityElement.Escape("<BO><LON_tJLRepay BrID=""001"" PrdID=""L99"" AcctID=""1001""/></BO>")), "001")
+        Assert.Equal({"0", "V009"}, {result(0), Codes(result)})
+    End Sub
+
     <Fact>
     Public Sub JLRepaymentRecordPasses()
         FreshDb(Rows)
@@ -120,8 +131,20 @@ Public Class RepaymentChequeTests
     <InlineData("BL_LoanChqH2H")>
     <InlineData("BL_PREMETCALC")>
     <InlineData("BL_WARENTNASH")>
-    Public Sub UnreadableMessageGivesNothing(ByVal blName As String)
-        Assert.Null(RunCap(blName, "FnRecValdtn", "U1", "<SCREEN>"))
+    Public Sub UnreadableMessageThrows(ByVal blName As String)
+        Assert.ThrowsAny(Of Exception)(Function() RunCap(blName, "FnRecValdtn", "U1", "<SCREEN>"))
+    End Sub
+
+    ' A message without the record's row throws to the caller rather than giving Nothing.
+    <Theory>
+    <InlineData("BL_LON_ERT", "FnRecValdtn")>
+    <InlineData("BL_LON_Prdchange", "FnRecValdtn")>
+    <InlineData("BL_LON_Insurance", "FnRecValdtn1")>
+    <InlineData("BL_LON_Provision", "FnRecValdtn1")>
+    <InlineData("BL_LON_SecTDS", "FnRecValdtn1")>
+    Public Sub MessageWithoutTheRecordThrows(ByVal blName As String, ByVal fn As String)
+        FreshDb(Rows)
+        Assert.ThrowsAny(Of Exception)(Function() RunCap(blName, fn, "U1", Screen()))
     End Sub
 
     ' ---- ERT and product change: branch, product, account, then FnchkFlds on the screen's table.
@@ -164,6 +187,18 @@ Public Class RepaymentChequeTests
         Assert.Equal(code, Codes(result))
     End Sub
 
+    ' A second call on one instance is judged on its own record: a failed first call leaves no status or message.
+    <Theory, MemberData(NameOf(RecScreens))>
+    Public Sub ErtSecondCallStartsClean(ByVal blName As String, ByVal table As String)
+        FreshDb(Rows)
+        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_LON_ERT).Assembly.GetType("WELNONO.BL_LOANS." & blName))
+        bl.ScrXmlCaption = Captions
+        Dim result() As String = bl.FnRecValdtn("U1", Record(table, "001", "L99", "1001"))
+        Assert.Equal("0", result(0))
+        result = bl.FnRecValdtn("U1", Record(table, "001", "L01", "1001"))
+        Assert.Equal({"-1", ""}, {result(0), Codes(result)})
+    End Sub
+
     <Fact>
     Public Sub ErtEmptyKeysSkipTheirChecks()
         FreshDb(Rows)
@@ -185,7 +220,7 @@ Public Class RepaymentChequeTests
     Public Sub SecRecordIsReadOnly(ByVal blName As String, ByVal fn As String)
         FreshDb(Rows)
         Assert.Equal("-1", Answer(blName, fn, "U1", Record("SAM_tERT", "001", "L01", "9999"))(0))
-        Assert.Null(RunCap(blName, fn, "U1", Screen()))
+        Assert.ThrowsAny(Of Exception)(Function() RunCap(blName, fn, "U1", Screen()))
     End Sub
 
     ' FnRecValdtn1 gives the account's record for second-level supervision, "0" for an account not held.
