@@ -238,7 +238,7 @@ Public Class BL_LetterOfCredit
 
             Dim strUnAuth(2) As String
             strUnAuth = objUnAuth.FnFetchFrmUnAuth(strUnqID, strMnuID, strScrMVal, strOprBrID)
-            If strLclRet(0) = "-1" Or strLclRet(0) = "6" Then
+            If strUnAuth(0) = "-1" Or strUnAuth(0) = "6" Then
                 If strOPRTN = "NC" Or strOPRTN = "GC" Or strOPRTN = "MC" Then
                     ' Only operations NC, GC and MC reach this block, and for them a missing
                     ' sanction date is V014. The age checks run only when the approval lookup

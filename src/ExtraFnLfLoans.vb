@@ -137,11 +137,11 @@ Public Class BL_LON_ERT
 
 
             ' This replaces StrLclRet with the array from FnchkFlds, so the values set by the
-            ' checks above are dropped. If it reports 1, its message replaces the accumulated text
-            ' in StrRet(1).
+            ' checks above are dropped. If it reports 1 and no check above failed, its message
+            ' becomes StrRet(1); after a failed check StrRet(1) keeps that check's messages.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
             ' This comparison is numeric, so a text that is not a number in StrLclRet(0) throws.
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
 
                 StrRet(1) = StrLclRet(1)
                 ' intretval is an Integer, so it holds -1 or 1, and the string comparisons below
@@ -413,9 +413,9 @@ Public Class BL_LON_Prdchange
 
 
             ' The returned array replaces StrLclRet, and a result of 1 replaces StrRet(1) with its
-            ' own message.
+            ' own message when no check above failed.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
 
                 StrRet(1) = StrLclRet(1)
                 intretval = 1

@@ -110,6 +110,13 @@ Public Class LetterMortSuitTests
         Assert.Equal(code, Codes(result))
     End Sub
 
+    ' A record with an entry waiting for authorisation is not held to the sanction window.
+    <Fact>
+    Public Sub LetterOfCreditAwaitingAuthorisationSkipsTheSanctionAge()
+        FreshDb(LcRows, "INSERT INTO LON_tLCCreation VALUES ('001','L01','1001','N')", "INSERT INTO FRW_tUnAuth VALUES ('LON01','001|L01|1001','001','U2')")
+        Assert.Equal("-1", Lc("NC", "S1", "SanctionDt=2026-05-31", "ValueDt=2026-11-10")(0))
+    End Sub
+
     <Fact>
     Public Sub LetterOfCreditMissingSanctionDateIsV014()
         FreshDb(LcRows)

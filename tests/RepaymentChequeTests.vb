@@ -175,11 +175,12 @@ Public Class RepaymentChequeTests
         Assert.Contains(text, result(1))
     End Sub
 
-    ' A record already held warns; beside a failed check the status stays "0" and its V017 replaces the messages.
+    ' A record already held warns; beside a failed check the status stays "0" and the failed check's messages stay.
     <Theory>
     <InlineData("BL_LON_ERT", "SAM_tERT", "L01", "1", "V017")>
-    <InlineData("BL_LON_ERT", "SAM_tERT", "L99", "0", "V017")>
+    <InlineData("BL_LON_ERT", "SAM_tERT", "L99", "0", "V002")>
     <InlineData("BL_LON_Prdchange", "Lon_tprdchange", "L01", "1", "V017")>
+    <InlineData("BL_LON_Prdchange", "Lon_tprdchange", "L99", "0", "V002")>
     Public Sub ErtRecordAlreadyHeldWarns(ByVal blName As String, ByVal table As String, ByVal prd As String, ByVal status As String, ByVal code As String)
         FreshDb(Rows, $"INSERT INTO {table} VALUES ('001','{prd}','1001')")
         Dim result() As String = Answer(blName, "FnRecValdtn", "U1", Record(table, "001", prd, "1001"))
