@@ -127,9 +127,9 @@ Public Class BL_PDCCancel_CCC
             ' This replaces the whole StrLclRet array, so the "0" flags written into it above are
             ' lost. Only strretval carries the earlier failures forward.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            If StrLclRet(0) = 1 Then
-                ' StrRet(1) is overwritten with FnchkFlds' text, so branch, product or account
-                ' messages appended above no longer reach the caller.
+            If StrLclRet(0) = 1 And strretval = "-1" Then
+                ' StrRet(1) takes FnchkFlds' text only when no branch, product or account check
+                ' above failed, so their messages still reach the caller.
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
@@ -274,10 +274,10 @@ Public Class BL_PDCScreen
                     strretval = "0"
                 End If
             End If
-            ' This replaces StrLclRet, and a result of 1 also overwrites StrRet(1), dropping the
-            ' messages appended above.
+            ' This replaces StrLclRet; a result of 1 overwrites StrRet(1) only when no check above
+            ' failed, so their messages are kept.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
@@ -419,10 +419,10 @@ Public Class BL_PDCScreen_CCC
                     strretval = "0"
                 End If
             End If
-            ' This replaces StrLclRet, and a result of 1 also overwrites StrRet(1), dropping the
-            ' messages appended above.
+            ' This replaces StrLclRet; a result of 1 overwrites StrRet(1) only when no check above
+            ' failed, so their messages are kept.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

@@ -137,10 +137,10 @@ Public Class BL_PDCCancel
                 End If
             End If
 
-            ' This result replaces StrLclRet. When it reports 1, its text replaces whatever
-            ' StrRet(1) held.
+            ' This result replaces StrLclRet. When it reports 1 and every check above passed, its
+            ' text replaces whatever StrRet(1) held.
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

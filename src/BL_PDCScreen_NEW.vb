@@ -133,9 +133,9 @@ Public Class BL_PDCScreen_NEW
             End If
             ''1. Check Branch Exists or not
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid)
-            ' When FnchkFlds returns "1" in its first slot, its message replaces any message
-            ' collected above.
-            If StrLclRet(0) = 1 Then
+            ' When FnchkFlds returns "1" in its first slot and no check above failed, its message
+            ' replaces StrRet(1).
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

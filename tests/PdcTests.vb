@@ -53,6 +53,15 @@ Public Class PdcTests
         Assert.Equal("V017", Codes(result))
     End Sub
 
+    ' A branch not granted to 001 fails with V025; the record already in SAM_tPDC must not replace that message.
+    <Theory, MemberData(NameOf(Screens))>
+    Public Sub FailedCheckKeepsItsMessageOverAnExistingRecord(ByVal blName As String)
+        FreshDb(Rows, "INSERT INTO LON_tAcctMst VALUES ('002','L01','2001')", "INSERT INTO SAM_tPDC VALUES ('002','L01','2001','C1')")
+        Dim result() As String = Check(blName, "002", "L01", "2001")
+        Assert.Equal("0", result(0))
+        Assert.Equal("V025", Codes(result))
+    End Sub
+
     <Fact>
     Public Sub OtherBranchNeedsAGrantForTheMenu()
         FreshDb(Rows, "INSERT INTO LON_tAcctMst VALUES ('002','L01','2001')")
