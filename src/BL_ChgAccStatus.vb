@@ -104,7 +104,7 @@ Public Class BL_ChgAccStatus
             End If
             'Fncall of the function to check whether the primary keys exist are not
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid, StrOperationTag, struserrole)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

@@ -155,11 +155,11 @@ Public Class BL_Demand
             If Not (strmode = "N") And Not (strmode = "NC") Then
                 REM        IF PASSES GOOFING-GOOFING if condition added for goofing
                 StrLclRet = objDAL.FnchkFlds(strunqid, strscrid, Brid, prdid, acctid, Demandhdrid)
-                ' On status 1, FnchkFlds' own message replaces slot 1, discarding text gathered
-                ' above from that slot but not from strerrmsg. Otherwise V025 is appended for
+                ' On status 1, FnchkFlds' own message replaces slot 1 only when every id check
+                ' passed; a failed check keeps its messages. Otherwise V025 is appended for
                 ' DemandHdrID.
                 If StrLclRet(0) = 1 Then
-                    StrRet(1) = StrLclRet(1)
+                    If strretval = "-1" Then StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "LON_tDemandHdr", "DemandHdrID")

@@ -127,7 +127,7 @@ Public Class BL_ManualLoanDemand
 
             End If
             StrLclRet = objDAL.FnchkFlds(strunqid, strscrid, Brid, prdid, acctid, objrecord)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

@@ -98,7 +98,7 @@ Public Class BL_NachAccStatus
 
 
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, Uniqueid, prdid, stroptag, struserrole)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

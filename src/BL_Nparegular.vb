@@ -113,7 +113,7 @@ Public Class BL_Nparegular
 
 
             StrLclRet = objDAL.FnchkFlds(strunqid, Brid, acctid, prdid, stroptag, struserrole)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else

@@ -227,12 +227,18 @@ Public Class DemandRateStatusTests
     End Sub
 
     <Theory>
-    <InlineData("BL_ChgAccStatus", "0")>
-    <InlineData("BL_Nparegular", "1")>
-    Public Sub RecordedStatusOutranksAFailedCheckOnlyForNpa(ByVal blName As String, ByVal expected As String)
-        ' Nparegular (like NachAccStatus) answers "1" for a recorded account even when a check failed.
-        FreshDb(Rows, "INSERT INTO Lon_tNachmandate VALUES ('002','L01','2001','UMRN2')", "INSERT INTO LON_tInstEnt (BrID,PrdID,AcctID,OpeningDt) VALUES ('002','L01','2001','2026-06-01')")
-        Assert.Equal(expected, Status(blName, "CLERK", "002", "L01", "2001")(0))
+    <InlineData("BL_ChgAccStatus", "002", "2001", "V002")>
+    <InlineData("BL_Nparegular", "002", "2001", "V002")>
+    <InlineData("BL_NachAccStatus", "002", "UMRN2", "V002")>
+    <InlineData("BL_Demand", "001", "9999", "V025")>
+    <InlineData("BL_ManualLoanDemand", "001", "9999", "V025")>
+    Public Sub RecordedRecordDoesNotHideAFailedCheck(ByVal blName As String, ByVal br As String, ByVal acct As String, ByVal codes As String)
+        ' A failed check stays "0" with its own messages, not FnchkFlds' V017, when the record is already recorded.
+        FreshDb(Rows, "INSERT INTO Lon_tNachmandate VALUES ('002','L01','2001','UMRN2')", "INSERT INTO LON_tInstEnt (BrID,PrdID,AcctID,OpeningDt) VALUES ('002','L01','2001','2026-06-01')",
+            "INSERT INTO LON_tDemandHdr VALUES ('D1','001','L01','9999','2026-12-01')")
+        Dim result() As String = If(blName.EndsWith("Demand"), Demand(blName, br, "L01", acct), Status(blName, "CLERK", br, "L01", acct))
+        Assert.Equal("0", result(0))
+        Assert.Equal(codes, TestDb.Codes(result))
     End Sub
 
     ' ---- BL_Mult_DEP_Approval ----
