@@ -24,6 +24,7 @@ Public Class BL_AstEnt
         Try
             IntResult = -1
             StrLclRet(0) = "-1"
+            strerrmsg = "" : StrLclRet(1) = ""
             dsOM = New DataSet
             dshdr = New DataSet
             'Retrive the structure of the xml file view the schema 

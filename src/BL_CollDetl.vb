@@ -49,6 +49,7 @@ Public Class BL_CollDetl
         Dim StrMsgText As String
         Try
             strretval = "-1"
+            strerrmsg = "<ERRMSG></ERRMSG>"
             dsOM = New DataSet
             strTemp = New DataSet
             Dim StrRet1(2) As String
@@ -261,6 +262,7 @@ Here:
             ' This local StrRet hides the class field, so results here do not carry over between
             ' calls.
             StrRet(0) = "-1"
+            strerrmsg = "<ERRMSG></ERRMSG>"
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             objXMLMsg.FuncGetXMLString(XMLmsg, dssecTemp, dsOM, strerrmsg)

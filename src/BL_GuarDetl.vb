@@ -58,6 +58,7 @@ Public Class BL_GuarDetl
 
         Try
             strretval = "-1"
+            strerrmsg = "" : StrRet(1) = ""
             dsOM = New DataSet
             ' Parses the request into dsOM and fills ColnEntVar with the environment values.
             ' ScrXmlSchema and ScrXmlCaption must be set before this call.
@@ -130,9 +131,9 @@ Public Class BL_GuarDetl
             End If
 
             ' FnchkFlds returns 1 in element 0 when it finds a problem. Its message then
-            ' replaces StrRet(1), including any message added above.
+            ' replaces StrRet(1) only when every check above passed, so failures keep theirs.
             StrLclRet = objDAL.FnchkFlds(strunqid, strBrid, stracctid, strprdid)
-            If StrLclRet(0) = 1 Then
+            If StrLclRet(0) = 1 And strretval = "-1" Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
@@ -176,6 +177,7 @@ Public Class BL_GuarDetl
             Dim ColnEntVar() As Collection
             Dim strRet(2) As String
             Dim strMsg(2) As String
+            strerrmsg = ""
 
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
 

@@ -36,6 +36,7 @@ Public Class BL_InsMst
             ' Reset first, so that an empty TopLvl, which skips the level check, still leaves "-1"
             ' for the final test.
             StrLclRet(0) = "-1"
+            strerrmsg = "" : StrRet(1) = ""
             dsOM = New DataSet
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)

@@ -34,6 +34,7 @@ Public Class Cls_BL_SecMaster
             strretval = "-1"
             StrRet(0) = "-1"
             strvalhigh = "-1"
+            strerrmsg = ""
             dsOM = New DataSet
             Dim ent As New DataSet
             Dim dsMain As New DataSet

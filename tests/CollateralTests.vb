@@ -142,6 +142,33 @@ Public Class CollateralTests
         Assert.Equal("-1", v.FnRecValdtn(Msg("A", "<LON_tSecValuation ValuationID=""VAL1"" BrID=""001"" PrdId=""L01"" AcctID=""1001""/>"), "U1")(0))
     End Sub
 
+    ' Nor do its messages: a failing record, then a valid one that comes back "-1" with none.
+    <Theory>
+    <MemberData(NameOf(FailingThenValid))>
+    Public Sub OneInstanceKeepsNoEarlierMessages(ByVal blName As String, ByVal fn As String, ByVal bad() As Object, ByVal good() As Object)
+        FreshDb(Rows, Masters)
+        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_CollDetl).Assembly.GetTypes().First(Function(t) t.Name = blName))
+        bl.ScrXmlCaption = Cap
+        Dim first() As String = CallByName(bl, fn, CallType.Method, bad)
+        Assert.Equal("0", first(0))
+        Dim result() As String = CallByName(bl, fn, CallType.Method, good)
+        Assert.Equal("-1", result(0))
+        Assert.Equal("", Codes(result))
+    End Sub
+
+    Public Shared Iterator Function FailingThenValid() As IEnumerable(Of Object())
+        Yield New Object() {"BL_CollDetl", "FnRecValdtn", New Object() {Coll("A", collID:="C9")}, New Object() {Coll("A")}}
+        Yield New Object() {"BL_CollDetl", "FnRecValdn", New Object() {Coll("A", collID:="C9")}, New Object() {Coll("A")}}
+        Yield New Object() {"BL_GuarDetl", "FnRecValdtn", New Object() {"U1", Guar("001", "L01", "9999")}, New Object() {"U1", Guar("001", "L01", "1001")}}
+        Yield New Object() {"BL_GuarDetl", "FnRecordValidation", New Object() {"U1", GuarGrid("G9")}, New Object() {"U1", GuarGrid("G1")}}
+        Yield New Object() {"BL_AstEnt", "FnRecValdtn", New Object() {"U1", Msg("NC", "<LON_tAssetClass AssetCode=""AS3"" AssetDesc=""Doubtful"" LowBound=""91"" UpperBound=""180""/>")},
+                            New Object() {"U1", Msg("MC", "<LON_tAssetClass AssetCode=""AS1"" AssetDesc=""Standard"" LowBound=""0"" UpperBound=""90""/>")}}
+        Yield New Object() {"BL_InsMst", "FnRecValdtn", New Object() {"U1", Msg("NC", "<LON_tInsHead InsCode=""I2"" InsCatg=""Fire"" TopLvl=""I0""/>")},
+                            New Object() {"U1", Msg("MC", "<LON_tInsHead InsCode=""I1"" InsCatg=""Fire"" TopLvl=""I0""/>")}}
+        Yield New Object() {"Cls_BL_SecMaster", "FnRecValdtn", New Object() {Msg("NC", "<LON_tSecMaster SecCode=""S2"" SecName=""Silver"" TopLevel=""S9""/>")},
+                            New Object() {Msg("MC", "<LON_tSecMaster SecCode=""S1"" SecName=""Gold"" TopLevel=""S0""/>")}}
+    End Function
+
     ' A message without the record's row throws instead of returning Nothing.
     <Theory>
     <InlineData("BL_AstEnt", "FnRecValdtn")>
@@ -188,8 +215,8 @@ Public Class CollateralTests
 
     <Theory>
     <InlineData("001", "1001", "1", "V017")>
-    <InlineData("002", "2001", "0", "V017")>
-    Public Sub LinkedAccountWarnsAndItsMessageReplacesFailures(ByVal br As String, ByVal acct As String, ByVal status As String, ByVal codes As String)
+    <InlineData("002", "2001", "0", "V002")>
+    Public Sub LinkedAccountWarnsButFailuresKeepTheirMessages(ByVal br As String, ByVal acct As String, ByVal status As String, ByVal codes As String)
         FreshDb(Rows, Masters, $"INSERT INTO LON_tGuarAcctLink VALUES ('{br}','L01','{acct}','G2')")
         Dim result() As String = Go("BL_GuarDetl", "FnRecValdtn", "U1", Guar(br, "L01", acct))
         Assert.Equal(status, result(0))
