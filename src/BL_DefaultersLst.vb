@@ -64,6 +64,7 @@ Public Class BL_DefaultersLst
             Dim IsOutst As String
             Dim isNU As String = "-1"
             StrLclRet(0) = "-1"
+            strerrmsg = ""
             dsOM = New System.Data.DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
 
@@ -147,6 +148,7 @@ Public Class BL_DefaultersLst
             dsxml = New DataSet()
             strgrid = New DataSet()
             strchkAct = New DataSet()
+            strerrmsg = ""
 
             objXMLMsg.FuncGetXMLString(XMLstr, ColnEntVar, dsxml, strerrmsg, ScrXmlSchema)
             strcusid = dsxml.Tables("LON_tDefaultersList").Rows(0).Item("CusID")

@@ -72,6 +72,7 @@ Public Class BL_DocMst
             Dim strlang As String
             IntResult = -1
             StrLclRet(0) = "-1"
+            strerrmsg = "" : StrRet(1) = ""
             REM Creation of DataSet
             dsOM = New DataSet
             dsOM = New DataSet

@@ -90,6 +90,7 @@ Public Class BL_InPrincipal
         Try
             ' strLclRet is a field, so it is reset to the pass value "-1" on every call.
             strLclRet(0) = "-1"
+            strerrmsg = ""
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strerrmsg, "")
             strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strUID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -162,6 +163,7 @@ Public Class BL_InPrincipal
             Dim ColnEntVar() As Collection
             Dim strRet(2) As String
             Dim strMsg(2) As String
+            strerrmsg = ""
 
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
 
@@ -221,6 +223,7 @@ Public Class BL_InPrincipal
             Dim ColnEntVar() As Collection
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
+            strerrmsg = ""
             objxml.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strcrtdby = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")

@@ -41,6 +41,7 @@ Public Class BL_LnApplnReg
             StrRet(0) = "-1"
             intretval = "-1"
             strretval = "-1"
+            strerrmsg = ""
             Dim ds, dt As New DataSet
             dsOM = New DataSet()
 

@@ -80,6 +80,7 @@ Public Class BL_LonDocDetl
             ReDim RetVal(2)
             ValRet(0) = "-1"
             RetVal(0) = "-1"
+            StrErrMsg = ""
             objXMLMsg.FuncGetXMLString(strxml, cntrNvar, dt, StrErrMsg, XMLSchema)
 
             strMnuID = objBSyGen.FnRtnEntColValue(cntrNvar, "evMnuId")

@@ -101,6 +101,7 @@ Public Class BL_RiskAssessment
             ' "-1" means all checks passed; a failed branch or product check sets it to "0" and
             ' later checks still run, so several messages can accumulate in one pass.
             strLclRet(0) = "-1"
+            strerrmsg = ""
 
             ' No schema is passed here, unlike FnRecordValidation and FnChkDelBRSAcctCreation,
             ' which pass the screen schema.
@@ -190,6 +191,7 @@ Public Class BL_RiskAssessment
             Dim strOBnkID As String
             Dim strOBrID As String
             Dim strLang As String
+            strerrmsg = ""
 
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, xmlds, strerrmsg, _ScrXmlSchema)
             strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
@@ -246,6 +248,7 @@ Public Class BL_RiskAssessment
         Dim StrRet(2) As String
         Dim strLclRet1(2) As String
         Try
+            strerrmsg = ""
             objxml.FuncGetXMLString(strxml, ColnEntVar, xmlds, strerrmsg, ScrXmlSchema)
             strcrtdby = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -268,7 +271,7 @@ Public Class BL_RiskAssessment
 
             retval = objDAL.FnBRSAcctCreationChk(struniqueid, strBrID, strPrdID, strAcctID)
             ' Any result other than "-1" blocks the request with V099 and status "0"; "-1" returns
-            ' status "-1" with the messages gathered so far.
+            ' status "-1" with this call's messages.
             If retval <> "-1" Then
                 StrRet(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V099", "VALIDATION", objttdev.FNReadResource("V099", strlang, "MSG"), "")

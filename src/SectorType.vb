@@ -30,6 +30,7 @@ Public Class SectorType
             strvalhigh = "-1"
             StrRet(0) = "-1"
             strretval = "-1"
+            strerrmsg = ""
             Dim ent As New DataSet
             Dim dsMain As New DataSet
             dsOM = New DataSet

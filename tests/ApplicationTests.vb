@@ -249,4 +249,35 @@ Public Class ApplicationTests
         Assert.Equal(status, result(0))
         Assert.Equal(codes1, Codes(result))
     End Sub
+
+    ' ---- Two calls on one instance, the first failing: the second returns only its own messages ----
+    Private Shared Function Dfl(ByVal cus As String, ByVal grd As String) As String
+        Return $"<LON_tDefaultersList CusID=""{cus}""/>" & New XElement("TBLCONTROL", New XAttribute("GDefaulterLst_GrdXml", Grid(grd))).ToString()
+    End Function
+
+    Public Shared ReadOnly SecondCallCases As IEnumerable(Of Object()) =
+        (From bl In {"BL_InPrincipal", "BL_RiskAssessment"}, c In New Object()() {
+            New Object() {"FnKeyFieldValdtion", Inst("009", "L01", "2001")},
+            New Object() {"FnRecordValidation", Inst("001", "L01", "2001", "B09")},
+            New Object() {"FnChkDelBRSAcctCreation", Inst("001", "L01", "1001")}}
+         Select New Object() {bl, c(0), c(1), Inst("001", "L01", "2001"), "-1", ""}).Concat(New Object()() {
+            New Object() {"BL_DefaultersLst", "FnRecValdtn", "<LON_tDefaultersList CusID='C9'/>", "<LON_tDefaultersList CusID='C9'/>", "0", "V025"},
+            New Object() {"BL_DefaultersLst", "FnChkDefaulterlst", Dfl("C1", "9999:NI"), Dfl("C1", "1001:NI"), "-1", ""},
+            New Object() {"BL_DocMst", "FnRecValdtn", "<LON_tDocumentType DocCode='D2' DocName='Title deed' HighLevel=''/>", "<LON_tDocumentType DocCode='D2' DocName='Valuation' HighLevel=''/>", "-1", ""},
+            New Object() {"BL_LnApplnReg", "FnRecValdtn", "<LON_tLnApplnReg LANo='A1' CusID='C9' BrID='001' PrdID='L01' SanctionBy=''/>", "<LON_tLnApplnReg LANo='A1' CusID='C1' BrID='001' PrdID='L01' SanctionBy=''/>", "-1", ""},
+            New Object() {"SectorType", "FnRecValdtn", "<LON_tSectorType SectorCode='S9' SectorName='Agriculture' HighLevel=''/>", "<LON_tSectorType SectorCode='S1' SectorName='Agriculture' HighLevel=''/>", "-1", ""},
+            New Object() {"BL_LonDocDetl", "FnKeyFiledValdtion", "<LON_tDocDetl BrID='002' PrdID='L01' AcctID='2001'/>", "<LON_tDocDetl BrID='001' PrdID='L01' AcctID='1001'/>", "-1", ""}})
+
+    <Theory, MemberData(NameOf(SecondCallCases))>
+    Public Sub SecondCallOnOneInstanceReturnsOnlyItsOwnMessages(ByVal blName As String, ByVal fn As String, ByVal first As String, ByVal second As String, ByVal status As String, ByVal codes1 As String)
+        FreshDb(Rows, "INSERT INTO BRS_tInstEnt VALUES ('001','L01','1001','','')")
+        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
+        bl.ScrXmlCaption = Cap
+        ' The message goes to the parameter whose name holds "xml", the unique id "U1" to the other.
+        Dim args = Function(rec As String) bl.GetType().GetMethod(fn).GetParameters().Select(Function(p) CObj(If(p.Name.ToLower().Contains("xml"), Msg("N", rec), "U1"))).ToArray()
+        CallByName(bl, fn, CallType.Method, args(first))
+        Dim result() As String = CallByName(bl, fn, CallType.Method, args(second))
+        Assert.Equal(status, result(0))
+        Assert.Equal(codes1, Codes(result))
+    End Sub
 End Class
