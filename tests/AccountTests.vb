@@ -358,8 +358,7 @@ Public Class AccountTests
     <InlineData("BL_AcctPayOuts", "FnRecValdn", "PayOutBrID=009")>
     Public Sub ASecondCallStartsAfresh(ByVal bl As String, ByVal fn As String, ByVal bad As String)
         FreshDb(Rows, InstEnt & "('001','L01','1001','Y','2031-12-01',NULL,NULL)")
-        Kept = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_AcctCreation).Assembly.GetType("WELNONO.BL_LOANS." & bl))
-        Kept.ScrXmlCaption = Captions
+        Kept = NewBL(Captions, bl)
         Try
             Dim one As Func(Of String, String()) = Function(f) If(bl = "BL_AcctPayOuts", PayRow(f), If(bl <> "BL_AcctCreation", Sch(bl, "MC", f),
                 If(fn = "FnRecValdtn", Rec("S1", f), Key(fn, "S1", "M", f))))

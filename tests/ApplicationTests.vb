@@ -271,12 +271,9 @@ Public Class ApplicationTests
     <Theory, MemberData(NameOf(SecondCallCases))>
     Public Sub SecondCallOnOneInstanceReturnsOnlyItsOwnMessages(ByVal blName As String, ByVal fn As String, ByVal first As String, ByVal second As String, ByVal status As String, ByVal codes1 As String)
         FreshDb(Rows, "INSERT INTO BRS_tInstEnt VALUES ('001','L01','1001','','')")
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Cap
-        ' The message goes to the parameter whose name holds "xml", the unique id "U1" to the other.
-        Dim args = Function(rec As String) bl.GetType().GetMethod(fn).GetParameters().Select(Function(p) CObj(If(p.Name.ToLower().Contains("xml"), Msg("N", rec), "U1"))).ToArray()
-        CallByName(bl, fn, CallType.Method, args(first))
-        Dim result() As String = CallByName(bl, fn, CallType.Method, args(second))
+        Dim bl As Object = NewBL(Cap, blName)
+        CallOn(bl, fn, Msg("N", first))
+        Dim result() As String = CallOn(bl, fn, Msg("N", second))
         Assert.Equal(status, result(0))
         Assert.Equal(codes1, Codes(result))
     End Sub

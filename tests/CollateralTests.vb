@@ -147,8 +147,7 @@ Public Class CollateralTests
     <MemberData(NameOf(FailingThenValid))>
     Public Sub OneInstanceKeepsNoEarlierMessages(ByVal blName As String, ByVal fn As String, ByVal bad() As Object, ByVal good() As Object)
         FreshDb(Rows, Masters)
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_CollDetl).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Cap
+        Dim bl As Object = NewBL(Cap, blName)
         Dim first() As String = CallByName(bl, fn, CallType.Method, bad)
         Assert.Equal("0", first(0))
         Dim result() As String = CallByName(bl, fn, CallType.Method, good)

@@ -278,18 +278,6 @@ Public Class DemandRateStatusTests
 
     ' ---- One instance, calls in turn ----
 
-    ' Calls fn on the instance bl with the message xml, user U1 and job role CLERK.
-    Private Shared Function CallOn(ByVal bl As Object, ByVal fn As String, ByVal xml As String) As String()
-        Return CallByName(bl, fn, CallType.Method, bl.GetType().GetMethod(fn).GetParameters().Select(
-            Function(p) CObj(If(p.Name.ToLower().Contains("xml"), xml, If(p.Name = "struserrole", "CLERK", "U1")))).ToArray())
-    End Function
-
-    Private Shared Function NewBL(ByVal blName As String) As Object
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_Demand).Assembly.GetTypes().First(Function(t) t.Name = blName))
-        bl.ScrXmlCaption = Cap
-        Return bl
-    End Function
-
     <Theory>
     <InlineData("BL_Demand", "FnRecValdtn", "A", "<LON_tDemandHdr DemandHdrID=""D1"" BrID=""001"" PrdID=""{0}"" AcctID=""1001"" BusnDt=""2026-12-15""/>", "L99", "L01", "V025")>
     <InlineData("BL_ManualLoanDemand", "FnRecValdtn", "A", "<LON_tDemandHdr DemandHdrID=""D1"" BrID=""001"" PrdID=""{0}"" AcctID=""1001"" BusnDt=""2026-12-15""/>", "L99", "L01", "")>
@@ -304,7 +292,7 @@ Public Class DemandRateStatusTests
     Public Sub ASecondCallIsJudgedOnItsOwnRecord(ByVal blName As String, ByVal fn As String, ByVal tag As String, ByVal row As String, ByVal bad As String, ByVal good As String, ByVal codes As String)
         ' A failed record first, then a valid one on the same instance: no status or message carries over.
         FreshDb(Rows, "INSERT INTO LON_tAcctMst VALUES ('001','L01','1002')")
-        Dim bl As Object = NewBL(blName)
+        Dim bl As Object = NewBL(Cap, blName)
         Assert.Equal("0", CallOn(bl, fn, Msg(tag, "CLERK", String.Format(row, bad)))(0))
         Dim result() As String = CallOn(bl, fn, Msg(tag, "CLERK", String.Format(row, good)))
         Assert.Equal("-1", result(0))
@@ -323,6 +311,6 @@ Public Class DemandRateStatusTests
     Public Sub AMessageWithoutTheRecordThrows(ByVal blName As String)
         ' The error reaches the caller instead of a result of Nothing.
         FreshDb(Rows)
-        Assert.ThrowsAny(Of Exception)(Function() CallOn(NewBL(blName), "FnRecValdtn", Msg("M", "CLERK", "")))
+        Assert.ThrowsAny(Of Exception)(Function() CallOn(NewBL(Cap, blName), "FnRecValdtn", Msg("M", "CLERK", "")))
     End Sub
 End Class

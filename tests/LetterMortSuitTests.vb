@@ -284,8 +284,7 @@ Public Class LetterMortSuitTests
     <InlineData("BL_Letterofcreditentry", "FnRecValdtn", "LON_tLCCreation")>
     Public Sub SecondCallOnOneInstance(ByVal bl As String, ByVal fn As String, ByVal tbl As String)
         FreshDb(Rows)
-        Dim obj As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = bl))
-        obj.ScrXmlCaption = Caption
+        Dim obj As Object = NewBL(Caption, bl)
         Dim rec As Func(Of String, String, String) = Function(br, acct) Msg("A", "S1", "<TBLCONTROL OprBrId=""001""/>", $"<{tbl} BrID=""{br}"" OprBrId=""001"" PrdID=""L01"" AcctID=""{acct}""/>")
         Dim result() As String = CallByName(obj, fn, CallType.Method, "U1", rec("002", "2001"))
         Assert.Equal("0", result(0))

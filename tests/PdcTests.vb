@@ -81,8 +81,7 @@ Public Class PdcTests
     <Theory, MemberData(NameOf(Screens))>
     Public Sub SecondRecordOnOneInstanceStartsClean(ByVal blName As String)
         FreshDb(Rows)
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_PDC).Assembly.GetType("WELNONO.BL_LOANS." & blName))
-        bl.ScrXmlCaption = Caption
+        Dim bl As Object = NewBL(Caption, blName)
         Dim result() As String = bl.FnRecValdtn("U1", Screen("<SAM_tPDC BrID=""001"" PrdId=""L99"" AcctID=""1001""/>"))
         Assert.Equal("0", result(0))
         result = bl.FnRecValdtn("U1", Screen("<SAM_tPDC BrID=""001"" PrdId=""L01"" AcctID=""1001""/>"))

@@ -192,8 +192,7 @@ Public Class RepaymentChequeTests
     <Theory, MemberData(NameOf(RecScreens))>
     Public Sub ErtSecondCallStartsClean(ByVal blName As String, ByVal table As String)
         FreshDb(Rows)
-        Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_LON_ERT).Assembly.GetType("WELNONO.BL_LOANS." & blName))
-        bl.ScrXmlCaption = Captions
+        Dim bl As Object = NewBL(Captions, blName)
         Dim result() As String = bl.FnRecValdtn("U1", Record(table, "001", "L99", "1001"))
         Assert.Equal("0", result(0))
         result = bl.FnRecValdtn("U1", Record(table, "001", "L01", "1001"))

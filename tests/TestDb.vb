@@ -37,10 +37,22 @@ Public Module TestDb
         Return RunWith(Caption, blName, fn, args)
     End Function
 
-    ' The same with other captions; a class without the ScrXmlCaption property gets none.
+    ' The same with other captions.
     Public Function RunWith(ByVal captions As String, ByVal blName As String, ByVal fn As String, ByVal ParamArray args() As Object) As Object
+        Return CallByName(NewBL(captions, blName), fn, CallType.Method, args)
+    End Function
+
+    ' Creates a BL class by name with the given captions; a class without the ScrXmlCaption property gets none.
+    Public Function NewBL(ByVal captions As String, ByVal blName As String) As Object
         Dim bl As Object = Activator.CreateInstance(GetType(WELNONO.BL_LOANS.BL_ChgSanAmt).Assembly.GetTypes().First(Function(t) t.Name = blName))
         If bl.GetType().GetProperty("ScrXmlCaption") IsNot Nothing Then bl.ScrXmlCaption = captions
-        Return CallByName(bl, fn, CallType.Method, args)
+        Return bl
+    End Function
+
+    ' Calls fn on the instance bl with the message xml, user U1 and job role CLERK, each given to
+    ' the parameter that its name fits.
+    Public Function CallOn(ByVal bl As Object, ByVal fn As String, ByVal xml As String) As String()
+        Return CallByName(bl, fn, CallType.Method, bl.GetType().GetMethod(fn).GetParameters().Select(
+            Function(p) CObj(If(p.Name.ToLower().Contains("xml"), xml, If(p.Name = "struserrole", "CLERK", "U1")))).ToArray())
     End Function
 End Module
