@@ -106,14 +106,14 @@ Public Class BL_AcctPayOuts
                 Dim rowcnt As Integer
                 Dim rowcnt1 As Integer
                 Dim grdrowcnt As Integer
-                Dim rowcount As Integer
+                Dim intPctTotal As Integer
                 Dim ExcescrdtYcnt As Integer
                 Dim IsOwnBankcnt As Integer
                 grdval = dsOM.Tables("TBLCONTROL").Rows(0).Item("GrdAcctPayOut_GrdXml")
                 Dim _loandsgrd As New DataSet
                 IsOwnBankcnt = 0
                 grdrowcnt = 0
-                Dim dstest As New DataSet
+                Dim dsPayType As New DataSet
                 Dim strxsd As String
                 Dim strsubxsd As String
                 ' Grid rules apply only to operation tags NC, MC, A and GC. Other non-delete tags
@@ -129,9 +129,9 @@ Public Class BL_AcctPayOuts
                             If _loandsgrd.Tables(0).Rows.Count > 0 Then
                                 ' Rows are grouped by PayOutType. When a row starts a new type
                                 ' (the first row, or a type different from the row above), every
-                                ' row of that type is copied into dstest and the credit
+                                ' row of that type is copied into dsPayType and the credit
                                 ' percentages are summed. A row that continues the same type
-                                ' leaves dstest empty, so its group is not summed twice.
+                                ' leaves dsPayType empty, so its group is not summed twice.
                                 For rowcnt = 0 To _loandsgrd.Tables(0).Rows.Count - 1
                                     If rowcnt > 0 Then
                                         If _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutType") <> _loandsgrd.Tables(0).Rows(rowcnt - 1).Item("PayOutType") Then
@@ -139,53 +139,53 @@ Public Class BL_AcctPayOuts
                                             Dim dr1() As DataRow
                                             Dim arr1() As Object
                                             dr1 = _loandsgrd.Tables(0).Select("PayoutType='" + _loandsgrd.Tables(0).Rows(rowcnt).Item("PayoutType") + "'")
-                                            dstest = New DataSet
+                                            dsPayType = New DataSet
                                             Dim objstrm As StringReader
                                             objstrm = New StringReader(strxsd)
-                                            dstest.ReadXmlSchema(objstrm)
+                                            dsPayType.ReadXmlSchema(objstrm)
                                             For intloopcntr = 0 To dr1.Length - 1
                                                 arr1 = dr1(intloopcntr).ItemArray
-                                                dstest.Tables(0).LoadDataRow(arr1, True)
+                                                dsPayType.Tables(0).LoadDataRow(arr1, True)
                                             Next
-                                            strsubxsd = dstest.GetXmlSchema().ToString()
+                                            strsubxsd = dsPayType.GetXmlSchema().ToString()
                                         Else
-                                            dstest = New DataSet
+                                            dsPayType = New DataSet
                                         End If
                                     Else
                                         Dim intloopcntr As Integer
                                         Dim dr1() As DataRow
                                         Dim arr1() As Object
                                         dr1 = _loandsgrd.Tables(0).Select("PayoutType='" + _loandsgrd.Tables(0).Rows(rowcnt).Item("PayoutType") + "'")
-                                        dstest = New DataSet
+                                        dsPayType = New DataSet
                                         Dim objstrm As StringReader
                                         objstrm = New StringReader(strxsd)
-                                        dstest.ReadXmlSchema(objstrm)
+                                        dsPayType.ReadXmlSchema(objstrm)
                                         For intloopcntr = 0 To dr1.Length - 1
                                             arr1 = dr1(intloopcntr).ItemArray
-                                            dstest.Tables(0).LoadDataRow(arr1, True)
+                                            dsPayType.Tables(0).LoadDataRow(arr1, True)
                                         Next
-                                        strsubxsd = dstest.GetXmlSchema().ToString()
+                                        strsubxsd = dsPayType.GetXmlSchema().ToString()
                                     End If
-                                    If dstest.Tables.Count > 0 Then
-                                        If dstest.Tables(0).Rows.Count > 0 Then
-                                            Dim val As Integer
-                                            For val = 0 To dstest.Tables(0).Rows.Count - 1
+                                    If dsPayType.Tables.Count > 0 Then
+                                        If dsPayType.Tables(0).Rows.Count > 0 Then
+                                            Dim intTypeRow As Integer
+                                            For intTypeRow = 0 To dsPayType.Tables(0).Rows.Count - 1
                                                 ' Blank or single-space percentages count as 0. The
                                                 ' change is made only in the copy: LoadDataRow
-                                                ' placed copies into dstest, so the grid rows keep
+                                                ' placed copies into dsPayType, so the grid rows keep
                                                 ' their values.
-                                                If dstest.Tables(0).Rows(val).Item("CreditPercentage") = "" Or _
-                                                    dstest.Tables(0).Rows(val).Item("CreditPercentage") = " " Then
-                                                    dstest.Tables(0).Rows(val).Item("CreditPercentage") = "0"
+                                                If dsPayType.Tables(0).Rows(intTypeRow).Item("CreditPercentage") = "" Or _
+                                                    dsPayType.Tables(0).Rows(intTypeRow).Item("CreditPercentage") = " " Then
+                                                    dsPayType.Tables(0).Rows(intTypeRow).Item("CreditPercentage") = "0"
                                                 End If
-                                                rowcount = rowcount + CInt(dstest.Tables(0).Rows(val).Item("CreditPercentage"))
+                                                intPctTotal = intPctTotal + CInt(dsPayType.Tables(0).Rows(intTypeRow).Item("CreditPercentage"))
                                             Next
                                             ' Each payout type's percentages must total exactly
                                             ' 100, or 0 when all are blank or zero. For example,
                                             ' 60 and 40 pass, while 60 and 30 total 90 and fail
                                             ' with V043. CInt rounds each value first, so 33.5
                                             ' counts as 34.
-                                            If rowcount <> 0 And rowcount <> 100 Then
+                                            If intPctTotal <> 0 And intPctTotal <> 100 Then
                                                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "CreditPercentage")
                                                 Dim str2, test1 As String
                                                 str2 = objthedll.FNReadResource("V043", strlang, "MSG")
@@ -193,13 +193,13 @@ Public Class BL_AcctPayOuts
                                                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V043", "VALIDATION", test1, "")
                                                 StrRet(0) = "1"
                                                 StrRet(1) = strerrmsg
-                                                ' rowcount is reset on both branches so the next
+                                                ' intPctTotal is reset on both branches so the next
                                                 ' type group starts from zero.
-                                                rowcount = 0
+                                                intPctTotal = 0
                                                 FnRecValdtn = StrRet
                                                 Exit Function
                                             Else
-                                                rowcount = 0
+                                                intPctTotal = 0
                                             End If
                                         End If
                                     End If
@@ -436,7 +436,7 @@ Public Class BL_AcctPayOuts
         Try
             Dim dsXml As New DataSet
             Dim dstest, dsMsg As DataSet
-            Dim brcid, acc_datetime, opertag, acid
+            Dim lnprid, acc_datetime, opertag, acid
             ' This local StrRet hides the class field within this function.
             Dim StrRet(2) As String, grd_xml
             dstest = New DataSet
@@ -447,12 +447,12 @@ Public Class BL_AcctPayOuts
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             objXMLMsg.FuncGetXMLString(XMLmsg, dsXml, dsMsg, strerrmsg)
             strlang = dsXml.Tables(0).Rows(0).Item("evUsrBrwLang")
-            ' Here brid, prid and acctid hold the payout target, while brcid and acid hold the
+            ' Here brid, prid and acctid hold the payout target, while lnprid and acid hold the
             ' loan's PrdID and AcctID.
             brid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PayOutBrID")
             prid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PayOutPrdID")
             acctid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PayOutAcctID")
-            brcid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PrdID")
+            lnprid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PrdID")
             acid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("AcctID")
             opertag = dsXml.Tables(0).Rows(0).Item("evOprtnTag")
             Dim paytype = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PayOutType")
@@ -494,7 +494,7 @@ Public Class BL_AcctPayOuts
                 ' Only own-bank targets are looked up; for other targets the account is kept as
                 ' entered.
                 If dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("IsOwnBank") = "Y" Then
-                    StrRet = objDAL.FnAcctIDchk(acc_datetime, brid, prid, acctid, brcid, acid)
+                    StrRet = objDAL.FnAcctIDchk(acc_datetime, brid, prid, acctid, lnprid, acid)
                     If StrRet(0) <> "-1" Then
                         StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutAcctID")
                         strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
