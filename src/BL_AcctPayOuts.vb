@@ -435,11 +435,10 @@ Public Class BL_AcctPayOuts
     Public Function FnRecValdn(ByVal XMLmsg As String) As String()
         Try
             Dim dsXml As New DataSet
-            Dim dstest, dsMsg As DataSet
+            Dim dsMsg As DataSet
             Dim lnprid, acc_datetime, opertag, acid
             ' This local StrRet hides the class field within this function.
             Dim StrRet(2) As String, grd_xml
-            dstest = New DataSet
             dsMsg = New DataSet
             StrRet(0) = "-1"
             dsOM = New DataSet
@@ -502,7 +501,6 @@ Public Class BL_AcctPayOuts
                         str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
                         StrRet(1) = strerrmsg
-                        StrRet(0) = StrRet(0)
                         FnRecValdn = StrRet
                         Exit Function
                     End If
