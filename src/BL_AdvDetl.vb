@@ -86,8 +86,6 @@ Public Class BL_AdvDetl
             StrRet(1) = strerrmsg
             FnRecValdtn = StrRet
         Catch ex As Exception
-            Dim StrErr As String
-            StrErr = Err.Description
             Throw
         End Try
     End Function

@@ -77,8 +77,6 @@ Public Class BL_AstEnt
             End If
             FnRecValdtn = StrLclRet
         Catch ex As Exception
-            Dim StrErr As String
-            StrErr = Err.Description
             Throw
         End Try
     End Function

@@ -120,8 +120,6 @@ Public Class BL_ChgAccStatus
             End If
             FnRecValdtn = StrRet
         Catch ex As Exception
-            Dim StrErr As String
-            StrErr = Err.Description
             Throw
         End Try
     End Function

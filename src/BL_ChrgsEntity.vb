@@ -71,8 +71,6 @@ Public Class BL_ChrgsEntity
             End If
             FnRecValdtn = StrLclRet
         Catch ex As Exception
-            Dim StrErr As String
-            StrErr = Err.Description
             Throw
         End Try
     End Function
