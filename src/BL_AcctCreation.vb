@@ -87,8 +87,8 @@ Public Class BL_AcctCreation
                 'Check for validation of operating branchid and Branch ID
                 Dim objDALSAM As New DAL_SAMCommon
                 ' Each check appends its message and moves on rather than returning early.
-                Dim strFacility As String = ds.Tables("LON_tInstEnt").Rows(0).Item("OprBrId")
-                Dim blnvalid As Boolean = objDALSAM.FnIsValidBrId(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("BrID"), strFacility, strMnuID)
+                Dim strLclOprBrID As String = ds.Tables("LON_tInstEnt").Rows(0).Item("OprBrId")
+                Dim blnvalid As Boolean = objDALSAM.FnIsValidBrId(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("BrID"), strLclOprBrID, strMnuID)
                 If blnvalid = False Then
                     strLclRet(0) = "0"
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strlang, "MSG"))
@@ -160,8 +160,8 @@ Public Class BL_AcctCreation
 
                 'Check for validation of operating branchid and Branch ID
                 Dim objDALSAM As New DAL_SAMCommon
-                Dim strFacility As String = ds.Tables("LON_tInstEnt").Rows(0).Item("OprBrId")
-                Dim blnvalid As Boolean = objDALSAM.FnIsValidBrId(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("BrID"), strFacility, strMnuID)
+                Dim strLclOprBrID As String = ds.Tables("LON_tInstEnt").Rows(0).Item("OprBrId")
+                Dim blnvalid As Boolean = objDALSAM.FnIsValidBrId(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("BrID"), strLclOprBrID, strMnuID)
                 If blnvalid = False Then
                     strLclRet(0) = "0"
                     strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strlang, "MSG"))
@@ -238,8 +238,8 @@ Public Class BL_AcctCreation
 
             'Check for validation of operating branchid and Branch ID
             Dim objDALSAM As New DAL_SAMCommon
-            Dim strFacility As String = ds.Tables("LON_tInstEnt").Rows(0).Item("OprBrId")
-            Dim blnvalid As Boolean = objDALSAM.FnIsValidBrId(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("BrID"), strFacility, strMnuID)
+            Dim strLclOprBrID As String = ds.Tables("LON_tInstEnt").Rows(0).Item("OprBrId")
+            Dim blnvalid As Boolean = objDALSAM.FnIsValidBrId(strUnqID, ds.Tables("LON_tInstEnt").Rows(0).Item("BrID"), strLclOprBrID, strMnuID)
             If blnvalid = False Then
                 strLclRet(0) = "0"
                 strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strlang, "MSG"))
