@@ -61,7 +61,7 @@ Public Class BL_AcctSchDetl
             prid = CType(dsOM.Tables(0).Rows(0)("PrdId"), String)
             acctid = CType(dsOM.Tables(0).Rows(0)("AcctID"), String)
             'Checking for row exists in the table
-            retval = CType(objDAL.FnKeyfldExist(CtxUsrId, brid, prid, acctid, strrevist), String)
+            retval = objDAL.FnKeyfldExist(CtxUsrId, brid, prid, acctid, strrevist)
             If retval <> "-1" Then
                 If stroprtag = "NC" Or stroprtag = "GC" Or stroprtag = "N" Then
                     intretval = 1
