@@ -38,7 +38,7 @@ Public Class BL_AcctSchDetl
     Function FnRecValdtn(ByVal XMLmsg As String) As String()
         Try
             dsOM = New DataSet()
-            Dim IntSpdM, IntSpdMinmum As Double
+            Dim IntSpdMaximum, IntSpdMinmum As Double
             Dim dsEV As New DataSet()
             Dim dsEV1 As New DataSet()
             StrRet(0) = "-1"
@@ -48,7 +48,7 @@ Public Class BL_AcctSchDetl
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
 
             objXMLMsg.FuncGetXMLString(XMLmsg, dsEV, dsEV1, strerrmsg)
-            Dim strrevist As Object = dsOM.Tables(0).Rows(0)("RevID")
+            Dim strrevid As Object = dsOM.Tables(0).Rows(0)("RevID")
             strbusndt = dsEV.Tables(0).Rows(0)("evBusnsDt")
 
             Dim stroprtag As Object = dsEV.Tables(0).Rows(0)("evOprtnTag")
@@ -61,7 +61,7 @@ Public Class BL_AcctSchDetl
             prid = CType(dsOM.Tables(0).Rows(0)("PrdId"), String)
             acctid = CType(dsOM.Tables(0).Rows(0)("AcctID"), String)
             'Checking for row exists in the table
-            retval = objDAL.FnKeyfldExist(CtxUsrId, brid, prid, acctid, strrevist)
+            retval = objDAL.FnKeyfldExist(CtxUsrId, brid, prid, acctid, strrevid)
             If retval <> "-1" Then
                 If stroprtag = "NC" Or stroprtag = "GC" Or stroprtag = "N" Then
                     intretval = 1
@@ -165,7 +165,7 @@ Public Class BL_AcctSchDetl
 
                 IntSpdMinmum = DsIntDv.Tables(0).Rows(0)("MinIntSpread")
 
-                IntSpdM = DsIntDv.Tables(0).Rows(0)("MaxIntSpread")
+                IntSpdMaximum = DsIntDv.Tables(0).Rows(0)("MaxIntSpread")
 
                 If dsOM.Tables("LON_tAcctSchDetl").Rows(0)("RevIntVariance") = "Lsthan" Then
 
@@ -179,7 +179,7 @@ Public Class BL_AcctSchDetl
 
 
                 ElseIf dsOM.Tables("LON_tAcctSchDetl").Rows(0)("RevIntVariance") = "Grthan" Then
-                    If CType(dsOM.Tables("LON_tAcctSchDetl").Rows(0)("RevIntVarRate"), Double) > IntSpdM Then
+                    If CType(dsOM.Tables("LON_tAcctSchDetl").Rows(0)("RevIntVarRate"), Double) > IntSpdMaximum Then
                         StrRet(0) = "0"
                         StrMsgParam = FnReadCaption(_ScrXmlCaption, "LON_tAcctSchDetl", "RevIntVarRate")
                         StrMsgParam = StrMsgParam + "|" + DsIntDv.Tables(0).Rows(0)("MaxIntSpread")
@@ -191,7 +191,7 @@ Public Class BL_AcctSchDetl
                 End If
             End If
             If stroprtag = "D" Then
-                strretval = objDAL.FnAcctSchAppChk(CtxUsrId, brid, prid, acctid, strrevist)
+                strretval = objDAL.FnAcctSchAppChk(CtxUsrId, brid, prid, acctid, strrevid)
                 If strretval <> "-1" Then
                     StrRet(0) = "1"
                 End If
