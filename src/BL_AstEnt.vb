@@ -35,21 +35,21 @@ Public Class BL_AstEnt
             Dim AssetCode, AssetDesc, LowBound, UpperBound As Object
             Dim retVal As Integer
             Dim intkeyexist As Object
-            Dim IntChkbound, retDesc As Integer
+            Dim IntChkDesc, retDesc As Integer
             StrBrwLang = dshdr.Tables(0).Rows(0).Item("evUsrBrwLang")
             StrOperationTag = dshdr.Tables(0).Rows(0).Item("evOprtnTag")
             AssetCode = dsOM.Tables(0).Rows(0).Item("AssetCode")
             AssetDesc = dsOM.Tables(0).Rows(0).Item("AssetDesc")
             LowBound = dsOM.Tables(0).Rows(0).Item("LowBound")
             UpperBound = dsOM.Tables(0).Rows(0).Item("UpperBound")
-            IntChkbound = "-1"
+            IntChkDesc = "-1"
             retVal = objDAL.FnKeyfldExist(strunqid, AssetCode)
             If StrOperationTag = "NC" Or StrOperationTag = "GC" Then
                 retVal = -1
             End If
             If AssetDesc <> "" Then
-                IntChkbound = objDAL.FnChkDesc(strunqid, AssetDesc, StrOperationTag)
-                If IntChkbound = "1" Then
+                IntChkDesc = objDAL.FnChkDesc(strunqid, AssetDesc, StrOperationTag)
+                If IntChkDesc = "1" Then
                     StrMsgParam = FnReadCaption(ScrXmlCaption, "LON_tAssetClass", "AssetDesc")
                     strerrmsg1 = objthedll.FNReadResource("V023", StrBrwLang, "MSG")
                     Dim strMsg = FnAssgnMsgParam(StrMsgParam, strerrmsg1)
@@ -57,7 +57,7 @@ Public Class BL_AstEnt
                     StrLclRet(1) = strerrmsg
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
-                    IntChkbound = "0"
+                    IntChkDesc = "0"
                 End If
             End If
             StrRet = objDAL.Fnchkbound(strunqid, AssetCode, LowBound, UpperBound, StrOperationTag)
@@ -66,10 +66,10 @@ Public Class BL_AstEnt
                 StrLclRet(0) = "0"
                 StrLclRet(1) = strerrmsg
             End If
-            If retVal = "-1" And StrRet(0) = "-1" And IntChkbound = "-1" Then
+            If retVal = "-1" And StrRet(0) = "-1" And IntChkDesc = "-1" Then
                 StrLclRet(0) = "-1"
             Else
-                If retVal = "1" And StrRet(0) = "-1" And IntChkbound = "-1" Then
+                If retVal = "1" And StrRet(0) = "-1" And IntChkDesc = "-1" Then
                     StrLclRet(0) = "1"
                 Else
                     StrLclRet(0) = "0"
