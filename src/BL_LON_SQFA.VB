@@ -61,7 +61,6 @@ Public Class BL_LON_SQFA
             Return StrRet
 
         Catch ex As Exception
-            Dim str As String = Err.Description
             Throw
         End Try
     End Function

@@ -47,7 +47,6 @@ Public Class BL_LON_SecValue
             Return StrRet
 
         Catch ex As Exception
-            Dim str As String = Err.Description
             Throw
         End Try
     End Function
@@ -70,7 +69,6 @@ Public Class BL_LON_SecValue
             Return StrRet
 
         Catch ex As Exception
-            Dim str As String = Err.Description
             Throw
         End Try
     End Function

@@ -145,7 +145,6 @@ Public Class BL_Letterofcreditentry
             Return StrRet
         Catch ex As Exception
             ' The exception is passed on to the caller.
-            Dim str As String = Err.Description
             Throw
         End Try
     End Function

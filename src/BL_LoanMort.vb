@@ -332,8 +332,6 @@ Public Class BL_LoanMort
 
         Catch ex As Exception
             ' The error is passed on to the caller.
-            Dim errs As String
-            errs = Err.Description
             Throw
         End Try
 

@@ -401,9 +401,7 @@ Public Class BL_LoanSarfaesi
 
         Catch ex As Exception
             ' Any exception is passed on to the caller.
-            Dim StrErr As String = Err.Description
             Throw
-            Exit Try
         End Try
 
 

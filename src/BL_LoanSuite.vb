@@ -308,7 +308,6 @@ Public Class BL_LoanSuite
             End If
             Return strRet
         Catch ex As Exception
-            Dim strErrDesc As String = Err.Description
             Throw
         End Try
     End Function
@@ -468,7 +467,6 @@ Public Class BL_LON_CancelLmt
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strErrDesc As String = Err.Description
             Throw
         End Try
     End Function
