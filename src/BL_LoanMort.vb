@@ -313,7 +313,6 @@ Public Class BL_LoanMort
         Try
             Dim strAcctNID As String
             Dim strbrid As String
-            Dim dsLocal As New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, ds, strErrMsg)
             strbrid = ds.Tables("LON_tInstEnt").Rows(0)("BrID")
             Dim Prdid As String = ds.Tables("LON_tInstEnt").Rows(0)("PrdId")

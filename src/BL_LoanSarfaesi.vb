@@ -374,7 +374,6 @@ Public Class BL_LoanSarfaesi
         Try
 
             Dim strBrid, strprdid, strAcctID As String
-            Dim DsAcct As New DataSet
 
             Call objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, ds, strErrMsg, "")
 

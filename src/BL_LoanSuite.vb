@@ -289,7 +289,6 @@ Public Class BL_LoanSuite
     Public Function FnRecValdtn1(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
 
-            Dim dsGrpSummary As New DataSet
             Dim StrBrId As String
             Dim StrPrdID As String
             Dim StrAcctId As String
