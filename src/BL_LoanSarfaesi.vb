@@ -90,7 +90,7 @@ Public Class BL_LoanSarfaesi
         Try
             ' Resets the status to -1 (no failure) before any check. Each failed check below sets
             ' it to "0" and none sets it back.
-            strLclRet(0) = CStr(-1)
+            strLclRet(0) = "-1"
             strErrMsg = ""
 
             ' The screen tags and the LON_tInstEnt and TBLCONTROL tables read below all come from
@@ -255,7 +255,7 @@ Public Class BL_LoanSarfaesi
     End Function
     Public Function FnKeyFieldValdtion1(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
-            strLclRet(0) = CStr(-1)
+            strLclRet(0) = "-1"
             strErrMsg = ""
 
             Call objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
@@ -337,7 +337,7 @@ Public Class BL_LoanSarfaesi
     Public Function FnRecValdtn(ByVal strUnqID As String, ByVal strXml As String) As String()
         Try
 
-            strLclRet(0) = CStr(-1)
+            strLclRet(0) = "-1"
             strErrMsg = ""
 
             Call objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strErrMsg, "")
