@@ -66,14 +66,14 @@ Public Class BL_Letterofcreditentry
             strEvBrId = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evBrId")
             Dim strMnuId As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evMnuId")
 
-            Dim strUsrBrwLang As DataSet
-            strUsrBrwLang = New DataSet
+            Dim dsEvHdr As DataSet
+            dsEvHdr = New DataSet
             ' The second parse supplies the event header row, which is read only for evOprtnTag.
-            objXMLMsg.FuncGetXMLString(XMLmsg, strUsrBrwLang, dsOM, strerrmsg)
+            objXMLMsg.FuncGetXMLString(XMLmsg, dsEvHdr, dsOM, strerrmsg)
 
 
             Dim strtranstype As Object
-            strtranstype = strUsrBrwLang.Tables(0).Rows(0).Item("evOprtnTag")
+            strtranstype = dsEvHdr.Tables(0).Rows(0).Item("evOprtnTag")
             ' Each check runs only for a non-empty field, so a blank field adds no message.
             If dsOM.Tables("LON_tLCCreation").Rows(0).Item("BrID") <> "" Then
                 strError = objDAL.FnBrIDchk(strunqid, strBrID)
