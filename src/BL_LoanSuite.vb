@@ -361,7 +361,7 @@ Public Class BL_LON_CancelLmt
 
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
-            Dim VBrIdchk As String
+            Dim VPrdIdchk As String
             Dim Ln As String
             strretval = "-1"
             strerrmsg = "" : StrRet(1) = ""
@@ -422,13 +422,13 @@ Public Class BL_LON_CancelLmt
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
                     strretval = "0"
-                    VBrIdchk = "1"
+                    VPrdIdchk = "1"
                 End If
             End If
-            ' The account check runs only when the product check did not fail. VBrIdchk is "1"
+            ' The account check runs only when the product check did not fail. VPrdIdchk is "1"
             ' only after a failed product lookup, so an account is never checked against a product
             ' already rejected.
-            If VBrIdchk = "1" Then
+            If VPrdIdchk = "1" Then
             ElseIf dsOM.Tables("SAM_tERT").Rows(0)("AcctID") <> "" Then
                 retval = objDAL.FnAcctIDchk(strunqid, Brid, prdid, acctid)
                 If retval <> "-1" Then
