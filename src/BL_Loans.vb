@@ -150,7 +150,6 @@ Public Class BL_PDCCancel_CCC
             Return StrRet
 
         Catch ex As Exception
-            Dim StrErrDesc As String = Err.Description
             Throw
         End Try
     End Function
@@ -295,7 +294,6 @@ Public Class BL_PDCScreen
             Return StrRet
 
         Catch ex As Exception
-            Dim StrErrDesc As String = Err.Description
             Throw
         End Try
     End Function
@@ -440,7 +438,6 @@ Public Class BL_PDCScreen_CCC
             Return StrRet
 
         Catch ex As Exception
-            Dim StrErrDesc As String = Err.Description
             Throw
         End Try
     End Function

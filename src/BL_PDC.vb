@@ -122,7 +122,6 @@ Public Class BL_PDC
             End If
             Return StrRet
         Catch ex As Exception
-            Dim StrFuncode As String = Err.Description
             Throw
         Finally
         End Try

@@ -47,7 +47,6 @@ Public Class BL_PDCBatch
 
         Dim strRetPrdIDChk As String
 
-        Dim str As String
         Dim DAL_SAM As DAL_SAMCommon
         Dim blnRetvalue As Boolean
 
@@ -161,7 +160,6 @@ Public Class BL_PDCBatch
             Return StrRet
 
         Catch Ex As Exception
-            str = Err.Description
             Throw
         End Try
 

@@ -154,7 +154,6 @@ Public Class BL_PDCScreen_EMP
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strerr As String = Err.Description
             Throw
         End Try
     End Function

@@ -153,7 +153,6 @@ Public Class BL_PDCScreen_NEW
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strerr As String = Err.Description
             Throw
         End Try
     End Function

@@ -166,7 +166,6 @@ Public Class BL_LON_ERT
 
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -240,7 +239,6 @@ Public Class BL_LON_Insurance
             StrRet(0) = "-1"
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -271,7 +269,6 @@ Public Class BL_LON_Insurance
             End If
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -437,7 +434,6 @@ Public Class BL_LON_Prdchange
 
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -512,7 +508,6 @@ Public Class BL_LON_Provision
             Return StrRet
 
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -541,7 +536,6 @@ Public Class BL_LON_Provision
             End If
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -570,7 +564,6 @@ Public Class BL_LON_Provision
 
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -645,7 +638,6 @@ Public Class BL_LON_SecTDS
             StrRet(0) = "-1"
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
@@ -673,7 +665,6 @@ Public Class BL_LON_SecTDS
             End If
             Return StrRet
         Catch ex As Exception
-            Dim ex1 As String = Err.Description
             Throw
         End Try
     End Function
