@@ -50,7 +50,7 @@ Public Class BL_PDC
             prdid = dsOM.Tables("SAM_tPDC").Rows(0)("PrdId")
             acctid = dsOM.Tables("SAM_tPDC").Rows(0)("AcctID")
 
-            Dim PrdType As String
+            Dim strPrdFlag As String
 
             'Validation for valid branch...
             If dsOM.Tables("SAM_tPDC").Rows(0)("BrID") <> "" Then
@@ -87,11 +87,11 @@ Public Class BL_PDC
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
                     strretval = "0"
-                    PrdType = "1"
+                    strPrdFlag = "1"
                 End If
             End If
 
-            If PrdType = "1" Then
+            If strPrdFlag = "1" Then
             ElseIf dsOM.Tables("SAM_tPDC").Rows(0)("AcctID") <> "" Then
                 retval = objDAL.FnAcctIDchk(strunqid, Brid, prdid, acctid)
                 If retval <> "-1" Then

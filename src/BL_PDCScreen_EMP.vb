@@ -46,7 +46,7 @@ Public Class BL_PDCScreen_EMP
     '------------------- functions used for this class ---------------------
     '-----------------------------------------------------------------------
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
-        Dim PrdTblCode As String
+        Dim strPrdFlag As String
         Try
 
             dsOM = New DataSet
@@ -105,12 +105,12 @@ Public Class BL_PDCScreen_EMP
                     strretval = "0"
                     ' Marks a product failure so the account check below is skipped, because that
                     ' check looks the account up by branch and product.
-                    PrdTblCode = "1"  ''''29/06/2009
+                    strPrdFlag = "1"  ''''29/06/2009
                 End If
             End If
 
 
-            If PrdTblCode = "1" Then
+            If strPrdFlag = "1" Then
                 '''''29/06/2009
             Else
                 If dsOM.Tables("SAM_tPDC").Rows(0).Item("AcctID") <> "" Then

@@ -45,7 +45,7 @@ Public Class BL_PDCScreen_NEW
     '------------------- functions used for this class ---------------------
     '-----------------------------------------------------------------------
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
-        Dim PrdTblCode As String
+        Dim strPrdFlag As String
         Try
 
             dsOM = New DataSet
@@ -104,12 +104,12 @@ Public Class BL_PDCScreen_NEW
                     strretval = "0"
                     ' Marks a product failure so the account check below is skipped, because that
                     ' check looks the account up by branch and product.
-                    PrdTblCode = "1"  ''''29/06/2009
+                    strPrdFlag = "1"  ''''29/06/2009
                 End If
             End If
 
 
-            If PrdTblCode = "1" Then
+            If strPrdFlag = "1" Then
                 '''''29/06/2009
             Else
                 If dsOM.Tables("SAM_tPDC").Rows(0).Item("AcctID") <> "" Then

@@ -40,7 +40,7 @@ Public Class BL_LON_ERT
     ''' table, a missing row or a DBNull in BrID, PrdId or AcctID, is rethrown to the caller.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
-        Dim str As String
+        Dim strPrdFlag As String
         Dim strLngId As String
         Try
             strretval = "-1"
@@ -101,15 +101,15 @@ Public Class BL_LON_ERT
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
                     strretval = "0"
-                    str = "1"
+                    strPrdFlag = "1"
 
                 End If
 
             End If
             ' The account check runs only if the product check raised no message in this call,
-            ' because FnAcctIDchk is also keyed on the product. The local str starts as Nothing on
+            ' because FnAcctIDchk is also keyed on the product. The local strPrdFlag starts as Nothing on
             ' each call, so an earlier call does not skip it.
-            If str = "1" Then
+            If strPrdFlag = "1" Then
 
             Else
 
@@ -331,7 +331,7 @@ Public Class BL_LON_Prdchange
     ''' messages, and an exception is rethrown.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
-        Dim str As String
+        Dim strPrdFlag As String
         Dim strLngId As String
         Try
             strretval = "-1"
@@ -377,14 +377,14 @@ Public Class BL_LON_Prdchange
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
                     strretval = "0"
-                    str = "1"
+                    strPrdFlag = "1"
 
                 End If
 
             End If
             ' The account check is skipped when this call's product check failed, because the
             ' account lookup also takes the product.
-            If str = "1" Then
+            If strPrdFlag = "1" Then
 
             Else
 
