@@ -68,14 +68,14 @@ Public Class BL_PDCCancel_CCC
                 strOp = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrId")
                 Dim tblNme As String
                 Dim fldName As String
-                Dim Reterrstr As String
+                Dim strLngId As String
                 Dim blnret As Boolean
                 tblNme = "SAM_tPDC"
                 fldName = "BrID"
                 blnret = objSAMDAL.FnIsValidBrId(strunqid, Brid, strOp, strEvent)
                 If blnret = False Then
                     StrMsgParam = objXMLMsg.FnReadCaption(_ScrXmlCaption, tblNme, fldName)
-                    strerrmsg1 = objthedll.FNReadResource("V025", Reterrstr, "MSG")
+                    strerrmsg1 = objthedll.FNReadResource("V025", strLngId, "MSG")
                     Dim Msg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     ' FuncAppendMessage receives the current strerrmsg each time, so later
                     ' messages are added to the text built by earlier checks.
@@ -224,14 +224,14 @@ Public Class BL_PDCScreen
                 strOp = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrId")
                 Dim tblNme As String
                 Dim fldName As String
-                Dim Reterrstr As String
+                Dim strLngId As String
                 Dim blnret As Boolean
                 tblNme = "SAM_tPDC"
                 fldName = "BrID"
                 blnret = objSAMDAL.FnIsValidBrId(strunqid, Brid, strOp, strEvent)
                 If blnret = False Then
                     StrMsgParam = objXMLMsg.FnReadCaption(_ScrXmlCaption, tblNme, fldName)
-                    strerrmsg1 = objthedll.FNReadResource("V025", Reterrstr, "MSG")
+                    strerrmsg1 = objthedll.FNReadResource("V025", strLngId, "MSG")
                     Dim Msg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", Msg, "")
                     StrLclRet(1) = strerrmsg
@@ -368,14 +368,14 @@ Public Class BL_PDCScreen_CCC
                 strOp = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrId")
                 Dim tblNme As String
                 Dim fldName As String
-                Dim Reterrstr As String
+                Dim strLngId As String
                 Dim blnret As Boolean
                 tblNme = "SAM_tPDC"
                 fldName = "BrID"
                 blnret = objSAMDAL.FnIsValidBrId(strunqid, Brid, strOp, strEvent)
                 If blnret = False Then
                     StrMsgParam = objXMLMsg.FnReadCaption(_ScrXmlCaption, tblNme, fldName)
-                    strerrmsg1 = objthedll.FNReadResource("V025", Reterrstr, "MSG")
+                    strerrmsg1 = objthedll.FNReadResource("V025", strLngId, "MSG")
                     Dim Msg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", Msg, "")
                     StrLclRet(1) = strerrmsg
