@@ -62,13 +62,13 @@ Public Class BL_PDCScreen_NEW
             If dsOM.Tables("SAM_tPDC").Rows(0).Item("BrID") <> "" Then
                 Dim objDALSAMCommon As New DAL_SAMCommon
                 Dim strMnuId As String = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
-                Dim strCntrlBnkID, strtable, strcolumn, strLngCode, strlclmsg As String
+                Dim strOprBrId, strtable, strcolumn, strLngCode, strlclmsg As String
                 ' The operating branch comes from TBLCONTROL, which must hold a row whenever BrID
                 ' is filled in.
-                strCntrlBnkID = dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                strOprBrId = dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
                 strtable = "SAM_tPDC"
                 strcolumn = "BrID"
-                Dim Isvalidbrid As Boolean = objDALSAMCommon.FnIsValidBrId(strunqid, Brid, strCntrlBnkID, strMnuId)
+                Dim Isvalidbrid As Boolean = objDALSAMCommon.FnIsValidBrId(strunqid, Brid, strOprBrId, strMnuId)
                 If Not Isvalidbrid Then
                     StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcolumn)
                     strerrmsg1 = objthedll.FNReadResource("V025", strLngCode, "MSG")
