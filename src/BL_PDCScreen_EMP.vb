@@ -63,7 +63,7 @@ Public Class BL_PDCScreen_EMP
             If dsOM.Tables("SAM_tPDC").Rows(0).Item("BrID") <> "" Then
                 Dim objDALSAMCommon As New DAL_SAMCommon
                 Dim strMnuId As String = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
-                Dim strOprBrId, strtable, strcolumn, strLngCode, strlclmsg As String
+                Dim strOprBrId, strtable, strcolumn, strLngCode As String
                 ' The operating branch comes from TBLCONTROL, which must hold a row whenever BrID
                 ' is filled in.
                 strOprBrId = dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
