@@ -40,7 +40,7 @@ Public Class BL_CollDetl
         Dim intindex As Integer
         Dim objSAM As DAL_SAMCommon
         Dim filteValues As DataRow
-        Dim CountrollbackIDchk As Object
+        Dim strOprtn As Object
         Dim AssetType, Auditor, VehicleType, ArticleType, SecOwnerBrID, SecOwnerCusID As Object
         Dim SecCode As Object
         Dim usrID As Object
@@ -58,7 +58,7 @@ Public Class BL_CollDetl
             ' menu, time, language, branch) read below.
             objXMLMsg.FuncGetXMLString(XMLmsg, strTemp, dsOM, strerrmsg)
             dtCollateralDetl = dsOM.Tables("LON_tCollatDetl").Rows(0)("Coll_ID")
-            CountrollbackIDchk = strTemp.Tables(0).Rows(0)("evOprtnTag")
+            strOprtn = strTemp.Tables(0).Rows(0)("evOprtnTag")
             filteValues = dsOM.Tables(0).Rows(0)
             SecCode = dsOM.Tables("LON_tCollatdetl").Rows(0)("SecCode")
 
@@ -70,7 +70,7 @@ Public Class BL_CollDetl
             dstemp = New DataSet
             ' The grid rows are checked only for the NC, MC and GC operation tags. Other tags skip
             ' straight to the header checks.
-            If CountrollbackIDchk = "NC" Or CountrollbackIDchk = "MC" Or CountrollbackIDchk = "GC" Then
+            If strOprtn = "NC" Or strOprtn = "MC" Or strOprtn = "GC" Then
                 ' The grid arrives as an XML string in the control table and is turned into its
                 ' own DataSet. An empty grid runs the loop zero times.
                 dstemp = objthedll.FnXMLToDS(dsOM.Tables("TBLCONTROL").Rows(0)("ColtDetGrd_GrdXml"), "")
@@ -187,7 +187,7 @@ Public Class BL_CollDetl
             End If
             ' The operation tag is passed so the account check can depend on the kind of
             ' operation.
-            retval = objDAL.FnAcctIDchk(usrID, brid, prid, acctid, CountrollbackIDchk)
+            retval = objDAL.FnAcctIDchk(usrID, brid, prid, acctid, strOprtn)
             If retval <> "-1" Then
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V015", "VALIDATION", objthedll.FNReadResource("V015", strBrwLng, "MSG"), "")
                 StrRet(1) = strerrmsg
@@ -210,7 +210,7 @@ Public Class BL_CollDetl
                     ' "-1". A delete goes on to its own check below.
                     StrRet(1) = StrRet1(1)
                     StrRet(0) = StrRet1(0)
-                    If CountrollbackIDchk <> "D" Then Return StrRet
+                    If strOprtn <> "D" Then Return StrRet
                 End If
             ElseIf dtCollateralDetl <> "" Then
                 retval = objDAL.FnKeyfldExist(usrID, dtCollateralDetl)
@@ -222,14 +222,14 @@ Public Class BL_CollDetl
                     StrRet(1) = strerrmsg
                     Return StrRet
                 End If
-            ElseIf CountrollbackIDchk = "A" Or CountrollbackIDchk = "R" Then
+            ElseIf strOprtn = "A" Or strOprtn = "R" Then
                 strretval = "0"
             End If
 Here:
             ' For deletes, the status comes from FncollatAppChk. Otherwise it comes from
             ' strretval, a class field that starts as "-1" and is set to "0" only for the A and R
             ' tags.
-            If CountrollbackIDchk = "D" Then
+            If strOprtn = "D" Then
                 strretval = objDAL.FncollatAppChk(usrID, brid, prid, acctid)
                 If strretval <> "-1" Then
                     StrRet(0) = "1"
@@ -266,8 +266,8 @@ Here:
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             objXMLMsg.FuncGetXMLString(XMLmsg, dssecTemp, dsOM, strerrmsg)
-            Dim CountrollbackIDchk, Coll_ID, CollExists As Object
-            CountrollbackIDchk = dssecTemp.Tables(0).Rows(0)("evOprtnTag")
+            Dim strOprtn, Coll_ID, CollExists As Object
+            strOprtn = dssecTemp.Tables(0).Rows(0)("evOprtnTag")
             Coll_ID = dsOM.Tables("LON_tCollatDetl").Rows(0)("Coll_ID")
             CollExists = dsOM.Tables("TBLCONTROL").Rows(0)("CollExists")
             Dim usrID As Object = dssecTemp.Tables(0).Rows(0)("evUsrId") + dssecTemp.Tables(0).Rows(0)("evMnuId") + dssecTemp.Tables(0).Rows(0)("evDateTime")
