@@ -34,8 +34,8 @@ Public Class BL_CollDetl
     ''' security type or the duplicate collateral ID check, and finally the delete-specific check.
     ''' </summary>
     Public Function FnRecValdtn(ByVal XMLmsg As String) As String()
-        Dim dtCollateralDetl As Object
-        Dim strTemp As DataSet
+        Dim Coll_ID As Object
+        Dim dsHdr As DataSet
         Dim dstemp As DataSet
         Dim intindex As Integer
         Dim objSAM As DAL_SAMCommon
@@ -51,22 +51,22 @@ Public Class BL_CollDetl
             strretval = "-1"
             strerrmsg = "<ERRMSG></ERRMSG>"
             dsOM = New DataSet
-            strTemp = New DataSet
+            dsHdr = New DataSet
             Dim StrRet1(2) As String
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
-            ' This second parse fills strTemp with the ev* header fields (operation tag, user,
+            ' This second parse fills dsHdr with the ev* header fields (operation tag, user,
             ' menu, time, language, branch) read below.
-            objXMLMsg.FuncGetXMLString(XMLmsg, strTemp, dsOM, strerrmsg)
-            dtCollateralDetl = dsOM.Tables("LON_tCollatDetl").Rows(0)("Coll_ID")
-            strOprtn = strTemp.Tables(0).Rows(0)("evOprtnTag")
+            objXMLMsg.FuncGetXMLString(XMLmsg, dsHdr, dsOM, strerrmsg)
+            Coll_ID = dsOM.Tables("LON_tCollatDetl").Rows(0)("Coll_ID")
+            strOprtn = dsHdr.Tables(0).Rows(0)("evOprtnTag")
             filteValues = dsOM.Tables(0).Rows(0)
             SecCode = dsOM.Tables("LON_tCollatdetl").Rows(0)("SecCode")
 
             ' The key passed to every DAL call joins user, menu and time with the spaces removed.
             ' For example "U1" + "M5" + "10 30" gives "U1M51030". FnRecValdn builds the same key
             ' without removing spaces.
-            usrID = strTemp.Tables(0).Rows(0)("evUsrId") + strTemp.Tables(0).Rows(0)("evMnuId") + Replace(strTemp.Tables(0).Rows(0)("evDateTime"), " ", "")
-            strBrwLng = strTemp.Tables(0).Rows(0)("evUsrBrwLang")
+            usrID = dsHdr.Tables(0).Rows(0)("evUsrId") + dsHdr.Tables(0).Rows(0)("evMnuId") + Replace(dsHdr.Tables(0).Rows(0)("evDateTime"), " ", "")
+            strBrwLng = dsHdr.Tables(0).Rows(0)("evUsrBrwLang")
             dstemp = New DataSet
             ' The grid rows are checked only for the NC, MC and GC operation tags. Other tags skip
             ' straight to the header checks.
@@ -163,8 +163,8 @@ Public Class BL_CollDetl
             acctid = dsOM.Tables(0).Rows(0)("AcctID")
             brid = dsOM.Tables(0).Rows(0)("BrID")
             prid = dsOM.Tables(0).Rows(0)("PrdId")
-            LoginBrID = strTemp.Tables(0).Rows(0)("evBrId")
-            mnuID = strTemp.Tables(0).Rows(0)("evMnuId")
+            LoginBrID = dsHdr.Tables(0).Rows(0)("evBrId")
+            mnuID = dsHdr.Tables(0).Rows(0)("evMnuId")
 
             objSAM = New DAL_SAMCommon
             retval = objSAM.FnIsValidBrId(usrID, brid, LoginBrID, mnuID)
@@ -212,8 +212,8 @@ Public Class BL_CollDetl
                     StrRet(0) = StrRet1(0)
                     If strOprtn <> "D" Then Return StrRet
                 End If
-            ElseIf dtCollateralDetl <> "" Then
-                retval = objDAL.FnKeyfldExist(usrID, dtCollateralDetl)
+            ElseIf Coll_ID <> "" Then
+                retval = objDAL.FnKeyfldExist(usrID, Coll_ID)
                 If retval = "-1" Then
                     GoTo Here
                 Else
