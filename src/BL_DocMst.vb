@@ -80,25 +80,25 @@ Public Class BL_DocMst
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
             strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Dim opertn As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
-            Dim str As Object
-            Dim dt As Object
+            Dim DocCode As Object
+            Dim DocName As Object
             ' Only the first table and row of dsOM are read, using the columns DocCode, DocName
             ' and HighLevel.
-            str = dsOM.Tables(0).Rows(0).Item("DocCode")
-            dt = dsOM.Tables(0).Rows(0).Item("DocName")
+            DocCode = dsOM.Tables(0).Rows(0).Item("DocCode")
+            DocName = dsOM.Tables(0).Rows(0).Item("DocName")
             Dim intretval1 As Integer = -1
             highlevel = dsOM.Tables(0).Rows(0).Item("HighLevel")
             ' -------------------------Pri-validation----------------------------------------------
 
-            intretval = objDAL.FnKeyfldExist(strunqid, str)
+            intretval = objDAL.FnKeyfldExist(strunqid, DocCode)
             ' For NC and GC operations the key result is forced to -1, so an existing code never
             ' yields "1".
             If (opertn = "NC" Or opertn = "GC") Then
                 intretval = -1
             End If
             ' An empty DocName skips the duplicate-description check and leaves intretval1 at -1.
-            If dt <> "" Then
-                intretval1 = objDAL.FnChkDesc(strunqid, dt, opertn)
+            If DocName <> "" Then
+                intretval1 = objDAL.FnChkDesc(strunqid, DocName, opertn)
                 If intretval1 = 1 Then
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "LON_tDocumentType", "DocName")
                     ' V023 is read in en-US, while V002 below uses the browser language from
