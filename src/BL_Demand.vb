@@ -208,9 +208,9 @@ Public Class BL_Demand
         ' Returns the DAL's answer for whether ChargeId is valid for PrdId. Exceptions are passed
         ' on to the caller.
         Try
-            Dim intretval As Boolean
-            intretval = objDAL.FnIsValidChargeId(StrUniqueId, PrdId, ChargeId)
-            If intretval = True Then
+            Dim blnValid As Boolean
+            blnValid = objDAL.FnIsValidChargeId(StrUniqueId, PrdId, ChargeId)
+            If blnValid = True Then
                 Return True
             Else
                 Return False
