@@ -158,7 +158,7 @@ Public Class BL_InPrincipal
             Dim strlang As String
             Dim strtblNM As String
             Dim strFldNM As String
-            Dim strtblNOD As String
+            Dim strOBrFldNM As String
             Dim strret1 As String
             Dim ColnEntVar() As Collection
             Dim strRet(2) As String
@@ -175,7 +175,7 @@ Public Class BL_InPrincipal
 
             strtblNM = "BRS_tInstEnt"
             strFldNM = "OBnkID"
-            strtblNOD = "OBrID"
+            strOBrFldNM = "OBrID"
             strOBnkID = ds.Tables("BRS_tInstEnt").Rows(0).Item("OBnkID")
             strOBrID = ds.Tables("BRS_tInstEnt").Rows(0).Item("OBrID")
 
@@ -198,7 +198,7 @@ Public Class BL_InPrincipal
                     strRet(0) = "0"
                     ' The caption comes from the OBrID field, so the message names the branch
                     ' field, not the bank field.
-                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtblNM, strtblNOD)
+                    StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtblNM, strOBrFldNM)
                     strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
                     strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strret1)
