@@ -137,15 +137,15 @@ Public Class BL_GuarDetl
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
-                intretval = CInt("-1")
+                intretval = -1
             End If
 
             ' Status rules: "-1" when every check passed, "1" when only FnchkFlds flagged, and
             ' "0" when any field check failed. For example, a bad branch together with an
             ' FnchkFlds flag of 1 gives "0".
-            If intretval = CInt("-1") And strretval = "-1" Then
+            If intretval = -1 And strretval = "-1" Then
                 StrRet(0) = "-1"
-            ElseIf intretval = CInt("1") And strretval = "-1" Then
+            ElseIf intretval = 1 And strretval = "-1" Then
                 StrRet(0) = "1"
             Else
                 StrRet(0) = "0"
