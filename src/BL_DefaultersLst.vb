@@ -112,7 +112,6 @@ Public Class BL_DefaultersLst
             Return StrRet
             ' --------------------------------- dependent Field Validation End ----------------------------------------------------------
         Catch ex As Exception
-            Dim strErrorDesc As String = Err.Description
             Throw
         End Try
 

@@ -192,7 +192,6 @@ Public Class BL_Demand
             Return StrRet
 
         Catch ex As Exception
-            Dim strErrorDesc As String = Err.Description
             Throw
         End Try
     End Function

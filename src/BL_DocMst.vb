@@ -142,7 +142,6 @@ Public Class BL_DocMst
             Return StrRet
 
         Catch ex As Exception
-            Dim strErrorDesc As String = Err.Description
             Throw
         End Try
 

@@ -82,7 +82,6 @@ Public Class BL_Effectivedate_UPD
             Return StrRet
 
         Catch ex As Exception
-            Dim strErrorDesc As String = Err.Description
             Throw
         End Try
     End Function
@@ -118,7 +117,6 @@ Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As
             Return StrRet
 
         Catch ex As Exception
-            Dim strErrorDesc As String = Err.Description
             Throw
         End Try
     End Function
@@ -159,7 +157,6 @@ Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As
             Return StrRet
 
         Catch ex As Exception
-            Dim strErrorDesc As String = Err.Description
             Throw
         End Try
     End Function

@@ -48,7 +48,6 @@ Public Class BL_FAM_AMC
             StrRet(0) = "-1"
             FnRecValdtn = StrRet
         Catch ex As Exception
-            Dim strEx As String = Err.Description
             Throw
         Finally
         End Try
@@ -75,7 +74,6 @@ Public Class BL_FAM_AMC
             End If
             FnRecValdtn1 = StrRet
         Catch ex As Exception
-            Dim strEx As String = Err.Description
             Throw
         Finally
         End Try

@@ -156,7 +156,6 @@ Public Class BL_GuarDetl
 
         Catch ex As Exception
             ' To raise the Error occured while running.
-            Dim strEx As String = Err.Description
             Throw
         Finally
         End Try

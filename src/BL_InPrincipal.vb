@@ -139,7 +139,6 @@ Public Class BL_InPrincipal
             Return strRet
         Catch ex As Exception
 
-            Dim strEx As String = Err.Description
             Throw
         Finally
         End Try

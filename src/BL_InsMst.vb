@@ -92,7 +92,6 @@ Public Class BL_InsMst
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strerror As String = Err.Description()
             Throw
 
         End Try
