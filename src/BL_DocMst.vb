@@ -75,7 +75,6 @@ Public Class BL_DocMst
             strerrmsg = "" : StrRet(1) = ""
             REM Creation of DataSet
             dsOM = New DataSet
-            dsOM = New DataSet
 
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
             strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")

@@ -38,7 +38,6 @@ Public Class BL_InsMst
             StrLclRet(0) = "-1"
             strerrmsg = "" : StrRet(1) = ""
             dsOM = New DataSet
-            dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
             Dim Lstrlang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Dim Lstroprtntag As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
