@@ -50,7 +50,6 @@ Public Class BL_LoanChqPrint
         Catch ex As Exception
 
             ' The exception is rethrown to the caller.
-            Dim str As String = Err.Description
             Throw
 
 

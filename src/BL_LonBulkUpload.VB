@@ -61,7 +61,6 @@ Public Class BL_LonBulkUpload
             Return StrRet
 
         Catch ex As Exception
-            Dim str As String = Err.Description
             Throw
         End Try
     End Function

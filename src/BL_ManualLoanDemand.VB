@@ -145,7 +145,6 @@ Public Class BL_ManualLoanDemand
             Return StrRet
 
         Catch ex As Exception
-            Dim str As String = Err.Description
             Throw
         End Try
     End Function

@@ -46,7 +46,6 @@ Public Class BL_Mult_DEP_Approval
             StrRet(0) = "-1"
             Return StrRet
         Catch ex As Exception
-            Dim StrFuncode As String = Err.Description
             Throw
         Finally
         End Try

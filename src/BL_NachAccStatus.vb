@@ -113,7 +113,6 @@ Public Class BL_NachAccStatus
             End If
             Return StrRet
         Catch ex As Exception
-            Dim StrFuncode As String = Err.Description
             Throw
         Finally
         End Try

@@ -128,7 +128,6 @@ Public Class BL_Nparegular
             End If
             Return StrRet
         Catch ex As Exception
-            Dim StrFuncode As String = Err.Description
             Throw
         Finally
         End Try

@@ -46,7 +46,6 @@ Public Class BL_PREMETCALC
             StrRet(0) = "-1"
             Return StrRet
         Catch ex As Exception
-            Dim strerr As String = Err.Description
             Throw
         End Try
     End Function

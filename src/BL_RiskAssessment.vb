@@ -172,7 +172,6 @@ Public Class BL_RiskAssessment
             Return strRet
 
         Catch ex As Exception
-            Dim errDesc As String = Err.Description
             Throw
         End Try
 

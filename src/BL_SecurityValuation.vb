@@ -63,7 +63,6 @@ Public Class BL_SecurityValuation
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strmsg As String = Err.Description
             Throw
         End Try
     End Function

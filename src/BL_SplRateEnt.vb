@@ -105,7 +105,6 @@ Public Class BL_SplRateEnt
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strmsg As String = Err.Description
             Throw
         End Try
     End Function

@@ -45,7 +45,6 @@ Public Class BL_WARENTNASH
             StrRet(0) = "-1"
             Return StrRet
         Catch ex As Exception
-            Dim strmsg As String = Err.Description
             Throw
         End Try
     End Function

@@ -52,7 +52,6 @@ Public Class BL_LoanChqH2H
         Catch ex As Exception
 
             ' The exception is rethrown to the caller.
-            Dim str As String = Err.Description
             Throw
 
 
