@@ -2,7 +2,6 @@ Option Explicit On
 Imports WELNONOFRW
 Imports WELNONOFRW.FRW
 Imports WELNONO.DAL_Loans
-Imports Microsoft.VisualBasic.CompilerServices
 Imports WELNONO.DAL_WELNONO
 ''' <summary>
 ''' Validation rules for the risk assessment screen. State such as ColnEntVar, strerrmsg, ds and

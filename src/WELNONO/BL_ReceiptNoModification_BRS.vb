@@ -4,7 +4,6 @@ Imports System.Xml
 Imports System.Data.SqlClient
 Imports WELNONOFRW
 Imports WELNONOFRW.FRW
-Imports Microsoft.VisualBasic.CompilerServices
 
 Namespace Global.WELNONO
 ''' <summary>
