@@ -42,7 +42,7 @@ Public Class Cls_BL_SecMaster
             objXMLMsg.FuncGetXMLString(XMLmsg, dsMain, ent, strerrmsg)
             Dim seccode, secname, toplvl As Object
             Dim strOpTag As Object
-            Dim strDate As Object
+            Dim strUnqID As Object
             Dim strLang As Object
             seccode = dsOM.Tables(0).Rows(0).Item("SecCode")
             secname = dsOM.Tables(0).Rows(0).Item("SecName")
@@ -50,11 +50,11 @@ Public Class Cls_BL_SecMaster
             strOpTag = dsMain.Tables(0).Rows(0).Item("evOprtnTag")
             ' This key is passed to every DAL check. It joins user ID, menu ID and event time with
             ' the spaces removed, e.g. "U1", "M7" and "10 30" give "U1M71030".
-            strDate = dsMain.Tables(0).Rows(0).Item("evUsrId") + dsMain.Tables(0).Rows(0).Item("evMnuId") + Replace(dsMain.Tables(0).Rows(0).Item("evDateTime"), " ", "")
+            strUnqID = dsMain.Tables(0).Rows(0).Item("evUsrId") + dsMain.Tables(0).Rows(0).Item("evMnuId") + Replace(dsMain.Tables(0).Rows(0).Item("evDateTime"), " ", "")
             strLang = dsMain.Tables(0).Rows(0).Item("evUsrBrwLang")
 
             If Not dsOM.Tables(0).Rows(0).Item("TopLevel") = "" Then
-                retval = objDAL.FnTopLvlChk(strDate, toplvl)
+                retval = objDAL.FnTopLvlChk(strUnqID, toplvl)
                 ' Any result other than "-1" is a TopLevel error. A TopLevel equal to the record's
                 ' own SecCode is forced into the same error.
                 If dsOM.Tables(0).Rows(0).Item("TopLevel") = dsOM.Tables(0).Rows(0).Item("SecCode") Then retval = "0"
@@ -66,7 +66,7 @@ Public Class Cls_BL_SecMaster
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strtempmsg)
                 End If
             End If
-            retval = objDAL.FnKeyfldExist(strDate, seccode)
+            retval = objDAL.FnKeyfldExist(strUnqID, seccode)
             If Not retval = "-1" Then
                 ' For NC and GC a non "-1" key result is not an error. For any other tag it
                 ' reports V002 on SecCode.
@@ -81,7 +81,7 @@ Public Class Cls_BL_SecMaster
                 End If
             End If
             If strOpTag = "NC" Or strOpTag = "GC" Or strOpTag = "MC" Then
-                retval = objDAL.FnSecNameChk(strDate, secname)
+                retval = objDAL.FnSecNameChk(strUnqID, secname)
                 Select Case retval
                     Case Is = "-1"
                         If strOpTag = "NC" Or strOpTag = "GC" Then

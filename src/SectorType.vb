@@ -39,19 +39,19 @@ Public Class SectorType
 
             Dim SCode, SName, TopLvlCode As Object
             Dim strOpTag As Object
-            Dim strDate As Object
+            Dim strUnqID As Object
             Dim strLang As Object
             SCode = dsOM.Tables(0).Rows(0).Item("SectorCode")
             SName = dsOM.Tables(0).Rows(0).Item("SectorName")
             TopLvlCode = dsOM.Tables(0).Rows(0).Item("HighLevel")
             strOpTag = dsMain.Tables(0).Rows(0).Item("evOprtnTag")
             ' The DAL key is user ID, menu ID and event time with the spaces removed.
-            strDate = dsMain.Tables(0).Rows(0).Item("evUsrId") + dsMain.Tables(0).Rows(0).Item("evMnuId") + Replace(dsMain.Tables(0).Rows(0).Item("evDateTime"), " ", "")
+            strUnqID = dsMain.Tables(0).Rows(0).Item("evUsrId") + dsMain.Tables(0).Rows(0).Item("evMnuId") + Replace(dsMain.Tables(0).Rows(0).Item("evDateTime"), " ", "")
 
             strLang = dsMain.Tables(0).Rows(0).Item("evUsrBrwLang")
 
             If Not dsOM.Tables(0).Rows(0).Item("HighLevel") = "" Then
-                retval = objDAL.FnHighLvlChk(strDate, TopLvlCode)
+                retval = objDAL.FnHighLvlChk(strUnqID, TopLvlCode)
                 ' A HighLevel equal to the sector's own code is forced into the same V002 error as
                 ' a failed parent lookup.
                 If dsOM.Tables(0).Rows(0).Item("HighLevel") = dsOM.Tables(0).Rows(0).Item("SectorCode") Then retval = "0"
@@ -63,7 +63,7 @@ Public Class SectorType
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strtempmsg)
                 End If
             End If
-            retval = objDAL.FnKeyfldExist(strDate, SCode)
+            retval = objDAL.FnKeyfldExist(strUnqID, SCode)
             If Not retval = "-1" Then
                 ' NC and GC accept a non "-1" key result. Other tags report V002 on SectorCode.
                 If strOpTag = "NC" Or strOpTag = "GC" Then
@@ -78,7 +78,7 @@ Public Class SectorType
             End If
 
             ' Unlike the security master, the name check runs for every operation tag.
-            retval = objDAL.FnSecNameChk(strDate, SName)
+            retval = objDAL.FnSecNameChk(strUnqID, SName)
             If retval = "-1" Then
                 If strOpTag = "NC" Or strOpTag = "GC" Then
                     strretval = "0"
