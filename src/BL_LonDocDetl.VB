@@ -64,7 +64,7 @@ Public Class BL_LonDocDetl
         Dim cntrNvar() As Collection
         Dim dt As DataSet
         Dim DALPrd As DAL_SAMCommon
-        Dim cusid As String
+        Dim strBrID As String
         Dim ProductID As String
         Dim ValRet(2) As String
         Dim RetVal(2) As String
@@ -87,9 +87,9 @@ Public Class BL_LonDocDetl
             strOprBrID = objBSyGen.FnRtnEntColValue(cntrNvar, "evBrID")
             StrtblNm = "INT_tAcctMst"
             'Branch code Validation
-            cusid = dt.Tables(0).Rows(0)("BrID")
+            strBrID = dt.Tables(0).Rows(0)("BrID")
             DALPrd = New DAL_SAMCommon
-            bVldtn = DALPrd.FnIsValidBrId(strUnqID, cusid, strOprBrID, strMnuID)
+            bVldtn = DALPrd.FnIsValidBrId(strUnqID, strBrID, strOprBrID, strMnuID)
 
             If bVldtn Then
             Else
