@@ -66,7 +66,6 @@ Public Class BL_LonDocDetl
         Dim DALPrd As DAL_SAMCommon
         Dim strBrID As String
         Dim ProductID As String
-        Dim ValRet(2) As String
         Dim RetVal(2) As String
         Dim StrAcctId As String
         Dim strFldDesc As String
@@ -78,7 +77,6 @@ Public Class BL_LonDocDetl
             dt = New DataSet
             ReDim StrRet(2)
             ReDim RetVal(2)
-            ValRet(0) = "-1"
             RetVal(0) = "-1"
             StrErrMsg = ""
             objXMLMsg.FuncGetXMLString(strxml, cntrNvar, dt, StrErrMsg, XMLSchema)

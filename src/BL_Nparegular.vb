@@ -43,7 +43,6 @@ Public Class BL_Nparegular
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String, ByVal struserrole As String) As String()
         Try
             Dim validbr As Boolean
-            Dim NewDs As DataSet = New DataSet
             strretval = "-1"
             strerrmsg = ""
             StrRet(1) = ""
