@@ -61,7 +61,7 @@ Public Class BL_ReceiptNoModification_BRS
         Dim ObjXML As New FRW.TTXMLMessage.clsXMLMessage()
         ' New String(2) gives indices 0 to 2; only 0 and 1 are filled, so slot 2 stays Nothing.
         Dim strRet As String() = New String(2) {}
-        Dim retval As String
+        Dim StrResourceMsg As String
         Dim StrMsg As String
         Dim StrMsgCaption As String
         Dim StrMsgParam As String
@@ -78,13 +78,13 @@ Public Class BL_ReceiptNoModification_BRS
             ' property has to be set before any check runs; the table and field names pick which
             ' caption fills the message parameter.
             StrMsgCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
-            retval = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrResourceMsg = ObjStr.FNReadResource("V023", strlang, "MSG")
             ' For "N" the fixed English text is used instead of the V023 resource, so strlang has
             ' no effect on this message.
             If strOPRTN = "N" Then ''Msg will be displayed based on full journey(Create or Modify,Reject,Close)
                 StrMsg = "Details Already Exist!"
             Else
-                StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, retval)
+                StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, StrResourceMsg)
             End If
 
             ' StrErrMsg is passed ByVal, so the appended message reaches the caller only through
@@ -97,8 +97,8 @@ Public Class BL_ReceiptNoModification_BRS
             StrtblNm = "DEP_tDupCertDetl"
             StrFldNm = "AcctID"
             StrMsgCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
-            retval = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, retval)
+            StrResourceMsg = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, StrResourceMsg)
             StrErrMsg = ObjXML.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrMsg, "")
             strRet(0) = "0"
             strRet(1) = StrErrMsg
@@ -116,7 +116,7 @@ Public Class BL_ReceiptNoModification_BRS
         Dim ObjStr As New FRW.TTDeveloper.StrManip
         Dim ObjXML As New FRW.TTXMLMessage.clsXMLMessage()
         Dim strRet As String() = New String(2) {}
-        Dim retval As String
+        Dim StrResourceMsg As String
         Dim StrMsg As String
         Dim StrMsgCaption As String
         Dim StrMsgParam As String
@@ -133,8 +133,8 @@ Public Class BL_ReceiptNoModification_BRS
             ' repeated in every branch of both check functions and must stay in step.
             StrFldNm = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf((intIDCode = 2 Or intIDCode = 22), "PrdID", IIf((intIDCode = 3 Or intIDCode = 33), "AcctID", "")))
             StrMsgCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
-            retval = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, retval)
+            StrResourceMsg = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, StrResourceMsg)
             StrErrMsg = ObjXML.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrMsg, "")
             strRet(0) = "-1"
             strRet(1) = StrErrMsg
@@ -143,8 +143,8 @@ Public Class BL_ReceiptNoModification_BRS
             StrtblNm = "DEP_tDupCertDetl"
             StrFldNm = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf((intIDCode = 2 Or intIDCode = 22), "PrdID", IIf((intIDCode = 3 Or intIDCode = 33), "AcctID", "")))
             StrMsgCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
-            retval = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, retval)
+            StrResourceMsg = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, StrResourceMsg)
             StrErrMsg = ObjXML.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrMsg, "")
             strRet(0) = "0"
             strRet(1) = StrErrMsg
@@ -166,7 +166,7 @@ Public Class BL_ReceiptNoModification_BRS
         Dim ObjStr As New FRW.TTDeveloper.StrManip
         Dim ObjXML As New FRW.TTXMLMessage.clsXMLMessage()
         Dim strRet As String() = New String(2) {}
-        Dim retval As String
+        Dim StrResourceMsg As String
         Dim StrMsg As String
         Dim StrMsgCaption As String
         Dim StrMsgParam As String
@@ -181,8 +181,8 @@ Public Class BL_ReceiptNoModification_BRS
             StrtblNm = "DEP_tDupCertDetl"
             StrFldNm = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf((intIDCode = 2 Or intIDCode = 22), "PrdID", IIf((intIDCode = 3 Or intIDCode = 33), "AcctID", "")))
             StrMsgCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
-            retval = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, retval)
+            StrResourceMsg = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, StrResourceMsg)
 
             StrErrMsg = ObjXML.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrMsg, "")
             strRet(0) = "-1"
@@ -192,8 +192,8 @@ Public Class BL_ReceiptNoModification_BRS
             StrtblNm = "DEP_tDupCertDetl"
             StrFldNm = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf((intIDCode = 2 Or intIDCode = 22), "PrdID", IIf((intIDCode = 3 Or intIDCode = 33), "AcctID", "")))
             StrMsgCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
-            retval = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, retval)
+            StrResourceMsg = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgCaption, StrResourceMsg)
             StrErrMsg = ObjXML.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrMsg, "")
             strRet(0) = "0"
             strRet(1) = StrErrMsg
