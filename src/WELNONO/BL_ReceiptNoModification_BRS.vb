@@ -64,7 +64,6 @@ Public Class BL_ReceiptNoModification_BRS
         Dim StrResourceMsg As String
         Dim StrMsg As String
         Dim StrMsgCaption As String
-        Dim StrMsgParam As String
         Dim StrFldNm As String
         Dim StrtblNm As String
         ' Both branches append a message, V023 on a match and V031 otherwise, so callers must
@@ -119,7 +118,6 @@ Public Class BL_ReceiptNoModification_BRS
         Dim StrResourceMsg As String
         Dim StrMsg As String
         Dim StrMsgCaption As String
-        Dim StrMsgParam As String
         Dim StrFldNm As String
         Dim StrtblNm As String
 
@@ -169,7 +167,6 @@ Public Class BL_ReceiptNoModification_BRS
         Dim StrResourceMsg As String
         Dim StrMsg As String
         Dim StrMsgCaption As String
-        Dim StrMsgParam As String
         Dim StrFldNm As String
         Dim StrtblNm As String
 
