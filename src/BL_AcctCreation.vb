@@ -33,7 +33,7 @@ Public Class BL_AcctCreation
     Dim StrtblNm, StrFldNm, StrMsgParam, strerrmsg1, strret1, XMLSchema, _ScrXmlCaption As String
     Dim strBrID, strPrdID, strAcctID, strAlterAcctID, strCusBrID, strCusID, strAppRegNo, StrDepDate As String
     Dim strIntDiv(2), strIntDivVal(2), strLclRet(2), strGroupID(2), strRet(2) As String
-    Dim dblIntVarTmp, dblIntVarTemp As Double
+    Dim dblMinIntSpread, dblMaxIntSpread As Double
     Dim intResult As Integer
     Dim GDate, GDDate, ValDate As Date
     Dim ds, dsGroupID, dsDiv, dsDivVal As New DataSet
@@ -772,14 +772,14 @@ Public Class BL_AcctCreation
 
                 ' When IsIntDev is "Y" both spreads are converted, so MinIntSpread and
                 ' MaxIntSpread must both be numeric even though only one is compared.
-                dblIntVarTmp = CDbl(dsDivVal.Tables(0).Rows(0).Item("MinIntSpread"))
-                dblIntVarTemp = CDbl(dsDivVal.Tables(0).Rows(0).Item("MaxIntSpread"))
+                dblMinIntSpread = CDbl(dsDivVal.Tables(0).Rows(0).Item("MinIntSpread"))
+                dblMaxIntSpread = CDbl(dsDivVal.Tables(0).Rows(0).Item("MaxIntSpread"))
                 ' Both branches reject a rate above the bound: under Lsthan the bound is
                 ' MinIntSpread, under Grthan it is MaxIntSpread. Example: MinIntSpread 1.5
                 ' with IntVarRate 2 under Lsthan gives V007. Any other IntVariance value skips
                 ' the check.
                 If (ds.Tables("LON_tInstEnt").Rows(0).Item("IntVariance") = "Lsthan") Then
-                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0).Item("IntVarRate")) > dblIntVarTmp Then
+                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0).Item("IntVarRate")) > dblMinIntSpread Then
                         strLclRet(0) = "0"
                         StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
                         StrMsgParam += "|" + dsDivVal.Tables(0).Rows(0).Item("MinIntSpread")
@@ -787,7 +787,7 @@ Public Class BL_AcctCreation
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 ElseIf ds.Tables("LON_tInstEnt").Rows(0).Item("IntVariance") = "Grthan" Then
-                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0).Item("IntVarRate")) > dblIntVarTemp Then
+                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0).Item("IntVarRate")) > dblMaxIntSpread Then
                         strLclRet(0) = "0"
                         StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
                         StrMsgParam += "|" + dsDivVal.Tables(0).Rows(0).Item("MaxIntSpread")

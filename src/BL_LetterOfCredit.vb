@@ -27,7 +27,7 @@ Public Class BL_LetterOfCredit
     Dim strBrID, strPrdID, strAcctID, strAlterAcctID, strCusBrID, strCusID, strAppRegNo As String
     Dim StrDepDate As String
     Dim strIntDiv(2), strIntDivVal(2), strLclRet(2), strGroupID(2), strRet(2) As String
-    Dim dblIntVarTmp, dblIntVarTemp As Double
+    Dim dblMinIntSpread, dblMaxIntSpread As Double
     Dim intResult As Integer
     Dim GDate, GDDate, ValDate As Date
     Dim ds As New DataSet
@@ -614,10 +614,10 @@ Public Class BL_LetterOfCredit
             If dsDiv.Tables(0).Rows(0)("IsIntDev") = "Y" Then
                 ' The Object is converted to Double implicitly, so an empty or missing spread
                 ' value throws InvalidCastException.
-                dblIntVarTmp = dsDivVal.Tables(0).Rows(0)("MinIntSpread")
-                dblIntVarTemp = dsDivVal.Tables(0).Rows(0)("MaxIntSpread")
+                dblMinIntSpread = dsDivVal.Tables(0).Rows(0)("MinIntSpread")
+                dblMaxIntSpread = dsDivVal.Tables(0).Rows(0)("MaxIntSpread")
                 If ds.Tables("LON_tInstEnt").Rows(0)("IntVariance") = "Lsthan" Then
-                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("IntVarRate")) > dblIntVarTmp Then
+                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("IntVarRate")) > dblMinIntSpread Then
                         strLclRet(0) = "0"
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
                         StrMsgParam = StrMsgParam + "|" + dsDivVal.Tables(0).Rows(0)("MinIntSpread")
@@ -625,7 +625,7 @@ Public Class BL_LetterOfCredit
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V007", "Validation", strret1)
                     End If
                 ElseIf ds.Tables("LON_tInstEnt").Rows(0)("IntVariance") = "Grthan" Then
-                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("IntVarRate")) > dblIntVarTemp Then
+                    If CDbl(ds.Tables("LON_tInstEnt").Rows(0)("IntVarRate")) > dblMaxIntSpread Then
                         strLclRet(0) = "0"
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "LON_tInstEnt", "IntVarRate")
                         StrMsgParam = StrMsgParam + "|" + dsDivVal.Tables(0).Rows(0)("MaxIntSpread")

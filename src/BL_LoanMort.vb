@@ -61,8 +61,8 @@ Public Class BL_LoanMort
     ''' </summary>
     Dim strIntDiv(2), strIntDivVal(2) As String
     Dim strLclRet(2), strGroupID(2), strRet(2) As String
-    Dim dblIntVarTmp As Double
-    Dim dblIntVarTemp As Double
+    Dim dblMinIntSpread As Double
+    Dim dblMaxIntSpread As Double
     Dim intResult As Integer
     Dim GDate As Date
     Dim GDDate As Date

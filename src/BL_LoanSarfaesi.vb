@@ -55,8 +55,8 @@ Public Class BL_LoanSarfaesi
     Dim strLclRet(2) As String
     Dim strGroupID(2) As String
     Dim strRet(2) As String
-    Dim dblIntVarTmp As Double
-    Dim dblIntVarTemp As Double
+    Dim dblMinIntSpread As Double
+    Dim dblMaxIntSpread As Double
     Dim intResult As Int32
     Dim GDate As Date
     Dim GDDate As Date

@@ -23,7 +23,7 @@ Public Class BL_LoanSuite
     Dim strret1 As String
     Dim strBrID, strPrdID, strAcctID, strAlterAcctID, strCusBrID, strCusID, strAppRegNo, StrDepDate As String
     Dim strIntDiv(2), strIntDivVal(2), strLclRet(2), strGroupID(2) As String
-    Dim dblIntVarTmp, dblIntVarTemp As Double
+    Dim dblMinIntSpread, dblMaxIntSpread As Double
     Dim intResult As Integer
     Dim strRet(2), XMLSchema As String
     Dim GDate, GDDate, ValDate As Date
