@@ -46,7 +46,7 @@ Public Class BL_AcctPayOuts
             objXMLMsg.FuncGetXMLString(XMLmsg, dsXml, dsMsg, strerrmsg)
             ' The browser language selects the text of each resource message.
             strlang = dsXml.Tables(0).Rows(0).Item("evUsrBrwLang")
-            Dim payid, optag, mnuid, brchid, datetime, grd_xml
+            Dim payid, optag, mnuid, brchid, strunqid, grd_xml
             Dim crntrow As DataRow
             payid = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PayOutID")
             optag = dsXml.Tables(0).Rows(0).Item("evOprtnTag")
@@ -54,7 +54,7 @@ Public Class BL_AcctPayOuts
             ' This key is passed to every DAL call. It joins the user id, the menu id and the
             ' event time with spaces removed. For example, "U1", "M7" and "10 45 00" give
             ' "U1M7104500".
-            datetime = dsXml.Tables(0).Rows(0).Item("evUsrId") + dsXml.Tables(0).Rows(0).Item("evMnuId") + _
+            strunqid = dsXml.Tables(0).Rows(0).Item("evUsrId") + dsXml.Tables(0).Rows(0).Item("evMnuId") + _
             Replace(dsXml.Tables(0).Rows(0).Item("evDateTime"), " ", "")
             acctid = dsOM.Tables(0).Rows(0).Item("AcctID")
             brid = dsOM.Tables(0).Rows(0).Item("BrID")
@@ -62,7 +62,7 @@ Public Class BL_AcctPayOuts
             brchid = dsXml.Tables(0).Rows(0).Item("evBrId")
             mnuid = dsXml.Tables(0).Rows(0).Item("evMnuId")
             Dim objRecValdtn As New DAL_SAMCommon
-            retval = objRecValdtn.FnIsValidBrId(datetime, brid, brchid, mnuid)
+            retval = objRecValdtn.FnIsValidBrId(strunqid, brid, brchid, mnuid)
             ' These header checks only mark failure in strretval and keep going, so all of their
             ' messages are collected before the grid checks run. A grid failure then returns at
             ' once with those messages included.
@@ -71,7 +71,7 @@ Public Class BL_AcctPayOuts
                 objthedll.FNReadResource("V012", strlang, "MSG"), "")
                 strretval = "0"
             End If
-            retval = objDAL.FnPayoutPrdIDchk(datetime, prid)
+            retval = objDAL.FnPayoutPrdIDchk(strunqid, prid)
             If retval <> "-1" Then
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V009", "VALIDATION", _
                 objthedll.FNReadResource("V009", strlang, "MSG"), "")
@@ -86,7 +86,7 @@ Public Class BL_AcctPayOuts
                 grd_xml = objthedll.FnXMLInEltFrmt(dsgrd)
                 dsgrd = objthedll.FnXMLToDS(grd_xml, "")
             End If
-            retval = objDAL.FnPayoutAcctIDchk(datetime, brid, prid, acctid)
+            retval = objDAL.FnPayoutAcctIDchk(strunqid, brid, prid, acctid)
             ' Result "2" fails only when grid XML was supplied but produced no tables. "-1" with
             ' an empty grid, and any result other than "0", pass this step.
             If retval = "2" Then
@@ -104,7 +104,7 @@ Public Class BL_AcctPayOuts
             If optag <> "D" Then
                 Dim grdval As Object
                 Dim rowcnt As Integer
-                Dim rowcnt1 As Integer
+                Dim intMaxSeqNo As Integer
                 Dim grdrowcnt As Integer
                 Dim intPctTotal As Integer
                 Dim ExcescrdtYcnt As Integer
@@ -124,7 +124,7 @@ Public Class BL_AcctPayOuts
                         grdval = objthedll.FnXMLInEltFrmt(_loandsgrd)
                         _loandsgrd = objthedll.FnXMLToDS(grdval, "")
                         strxsd = _loandsgrd.GetXmlSchema.ToString
-                        rowcnt1 = 1
+                        intMaxSeqNo = 1
                         If _loandsgrd.Tables.Count > 0 Then
                             If _loandsgrd.Tables(0).Rows.Count > 0 Then
                                 ' Rows are grouped by PayOutType. When a row starts a new type
@@ -187,10 +187,10 @@ Public Class BL_AcctPayOuts
                                             ' counts as 34.
                                             If intPctTotal <> 0 And intPctTotal <> 100 Then
                                                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "CreditPercentage")
-                                                Dim str2, test1 As String
-                                                str2 = objthedll.FNReadResource("V043", strlang, "MSG")
-                                                test1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, str2)
-                                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V043", "VALIDATION", test1, "")
+                                                Dim strResMsg, strFnlMsg As String
+                                                strResMsg = objthedll.FNReadResource("V043", strlang, "MSG")
+                                                strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strResMsg)
+                                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V043", "VALIDATION", strFnlMsg, "")
                                                 StrRet(0) = "1"
                                                 StrRet(1) = strerrmsg
                                                 ' intPctTotal is reset on both branches so the next
@@ -207,10 +207,10 @@ Public Class BL_AcctPayOuts
                                     ' string "0" is rejected here.
                                     If _loandsgrd.Tables(0).Rows(rowcnt).Item("SequenceNo") = "0" Then
                                         StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "SequenceNo")
-                                        Dim str2, test1 As String
-                                        str2 = objthedll.FNReadResource("V002", strlang, "MSG")
-                                        test1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, str2)
-                                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", test1, "")
+                                        Dim strResMsg, strFnlMsg As String
+                                        strResMsg = objthedll.FNReadResource("V002", strlang, "MSG")
+                                        strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strResMsg)
+                                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                                         StrRet(0) = "1"
                                         StrRet(1) = strerrmsg
                                         FnRecValdtn = StrRet
@@ -234,7 +234,7 @@ Public Class BL_AcctPayOuts
                                     ' product and account. Any result other than "-1" in the first
                                     ' element rejects the row. The returned array replaces StrRet,
                                     ' and both of its slots are set again before any return.
-                                    StrRet = objDAL.FnAcctIDchk(datetime, _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutBrID"), _
+                                    StrRet = objDAL.FnAcctIDchk(strunqid, _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutBrID"), _
                                                                 _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutPrdID"), _
                                                                 _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutAcctID"), _
                                                                     prid, acctid)
@@ -243,10 +243,10 @@ Public Class BL_AcctPayOuts
                                                       _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutBrID") + _
                                                       _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutPrdID") + _
                                                       _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutAcctID")
-                                        Dim str2, test1 As String
-                                        str2 = objthedll.FNReadResource("V002", strlang, "MSG")
-                                        test1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, str2)
-                                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", test1, "")
+                                        Dim strResMsg, strFnlMsg As String
+                                        strResMsg = objthedll.FNReadResource("V002", strlang, "MSG")
+                                        strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strResMsg)
+                                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                                         StrRet(0) = "1"
                                         StrRet(1) = strerrmsg
                                         FnRecValdtn = StrRet
@@ -257,14 +257,14 @@ Public Class BL_AcctPayOuts
                                 ' account's stored payout types. Any result other than "-1" is
                                 ' rejected as V002.
                                 If _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutType") <> "" Then
-                                    retval = objDAL.FnPayoutTypeExist(datetime, dsOM.Tables(0).Rows(0).Item("BrID"), dsOM.Tables(0).Rows(0).Item("PrdID"), dsOM.Tables(0).Rows(0).Item("AcctID"), _
+                                    retval = objDAL.FnPayoutTypeExist(strunqid, dsOM.Tables(0).Rows(0).Item("BrID"), dsOM.Tables(0).Rows(0).Item("PrdID"), dsOM.Tables(0).Rows(0).Item("AcctID"), _
                                                    _loandsgrd.Tables(0).Rows(rowcnt).Item("PayOutType"))
                                     If retval <> "-1" Then
                                         StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutType")
-                                        Dim str2, test1 As String
-                                        str2 = objthedll.FNReadResource("V002", strlang, "MSG")
-                                        test1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, str2)
-                                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", test1, "")
+                                        Dim strResMsg, strFnlMsg As String
+                                        strResMsg = objthedll.FNReadResource("V002", strlang, "MSG")
+                                        strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strResMsg)
+                                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                                         StrRet(0) = "1"
                                         StrRet(1) = strerrmsg
                                         FnRecValdtn = StrRet
@@ -293,32 +293,32 @@ Public Class BL_AcctPayOuts
                                 Next
                                 If dsseq.Tables(0).Rows.Count > 1 Then
                                     StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "SequenceNo")
-                                    Dim str2, test1 As String
-                                    str2 = objthedll.FNReadResource("V002", strlang, "MSG")
-                                    test1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, str2)
-                                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", test1, "")
+                                    Dim strResMsg, strFnlMsg As String
+                                    strResMsg = objthedll.FNReadResource("V002", strlang, "MSG")
+                                    strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strResMsg)
+                                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                                     StrRet(0) = "1"
                                     StrRet(1) = strerrmsg
                                     FnRecValdtn = StrRet
                                     Exit Function
                                 End If
                             Next
-                            rowcnt1 = _loandsgrd.Tables(0).Rows.Count
+                            intMaxSeqNo = _loandsgrd.Tables(0).Rows.Count
                             Dim rck As Integer
                             Dim PayOuttype As String
                             ' The highest sequence number must not exceed the row count. Because
-                            ' rowcnt1 starts at the row count, only larger values are recorded.
-                            ' For example, three rows numbered 1, 2 and 5 end with rowcnt1 = 5 >
+                            ' intMaxSeqNo starts at the row count, only larger values are recorded.
+                            ' For example, three rows numbered 1, 2 and 5 end with intMaxSeqNo = 5 >
                             ' 3, which fails with V063 and names the type of the row numbered 5.
                             For rck = 0 To _loandsgrd.Tables(0).Rows.Count - 1
-                                If rowcnt1 < _loandsgrd.Tables(0).Rows(rck).Item("SequenceNo") Then
-                                    rowcnt1 = _loandsgrd.Tables(0).Rows(rck).Item("SequenceNo")
+                                If intMaxSeqNo < _loandsgrd.Tables(0).Rows(rck).Item("SequenceNo") Then
+                                    intMaxSeqNo = _loandsgrd.Tables(0).Rows(rck).Item("SequenceNo")
                                     PayOuttype = _loandsgrd.Tables(0).Rows(rck).Item("PayOutType")
                                 End If
                             Next
                             ' Zero and duplicate numbers are already rejected. So n distinct
                             ' positive sequence numbers that pass here are exactly 1 to n.
-                            If rowcnt1 > _loandsgrd.Tables(0).Rows.Count Then
+                            If intMaxSeqNo > _loandsgrd.Tables(0).Rows.Count Then
                                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tAcctPayOuts", "SequenceNo")
                                 StrMsgParam = (StrMsgParam) & "|" & _loandsgrd.Tables(0).Rows.Count
                                 StrMsgParam = (StrMsgParam) & "|" & TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutType") & " " & PayOuttype
@@ -328,11 +328,11 @@ Public Class BL_AcctPayOuts
                                 ' both differ from "-1", the passing value.
                                 StrRet(0) = "0"
                                 StrRet(1) = strerrmsg
-                                rowcnt1 = 0
+                                intMaxSeqNo = 0
                                 FnRecValdtn = StrRet
                                 Exit Function
                             End If
-                            rowcnt1 = 0
+                            intMaxSeqNo = 0
                         End If
                     End If
                     ' At most one own-bank row may carry the excess amount credit.
@@ -365,7 +365,7 @@ Public Class BL_AcctPayOuts
                 ' FnKeyfldExist must return "-1" for a supplied payout id; any other value adds
                 ' V002.
                 If payid <> "" Then
-                    retval = objDAL.FnKeyfldExist(datetime, payid)
+                    retval = objDAL.FnKeyfldExist(strunqid, payid)
                     If retval <> "-1" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", _
                        objthedll.FNReadResource("V002", strlang, "MSG") & " PayoutID", "")
@@ -393,7 +393,7 @@ Public Class BL_AcctPayOuts
                 objDAL.ScrXmlSchema = _ScrXmlSchema
                 ' A delete passes only when FnPayoutAppChk returns "-1"; any other value adds
                 ' V099.
-                retval = objDAL.FnPayoutAppChk(datetime, brid, prid, acctid)
+                retval = objDAL.FnPayoutAppChk(strunqid, brid, prid, acctid)
                 If retval <> "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V099", "VALIDATION", _
                     objthedll.FNReadResource("V099", strlang, "MSG"), "")
@@ -436,7 +436,7 @@ Public Class BL_AcctPayOuts
         Try
             Dim dsXml As New DataSet
             Dim dsMsg As DataSet
-            Dim lnprid, acc_datetime, opertag, acid
+            Dim lnprid, strunqid, opertag, acid
             ' This local StrRet hides the class field within this function.
             Dim StrRet(2) As String, grd_xml
             dsMsg = New DataSet
@@ -456,17 +456,17 @@ Public Class BL_AcctPayOuts
             opertag = dsXml.Tables(0).Rows(0).Item("evOprtnTag")
             Dim paytype = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PayOutType")
             Dim seqno = dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("SequenceNo")
-            acc_datetime = dsXml.Tables(0).Rows(0).Item("evUsrId") + dsXml.Tables(0).Rows(0).Item("evMnuId") + _
+            strunqid = dsXml.Tables(0).Rows(0).Item("evUsrId") + dsXml.Tables(0).Rows(0).Item("evMnuId") + _
             Replace(dsXml.Tables(0).Rows(0).Item("evDateTime"), " ", "")
             grd_xml = dsOM.Tables("TBLCONTROL").Rows(0).Item("GrdAcctPayOut_GrdXml")
             If Trim(brid) <> "" Then
-                StrRet = objDAL.FnBrIDchk(acc_datetime, brid)
+                StrRet = objDAL.FnBrIDchk(strunqid, brid)
                 If StrRet(0) <> "-1" Then
                     StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutBrID")
                     strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
-                    Dim str2 As String
-                    str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
+                    Dim strFnlMsg As String
+                    strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                     StrRet(1) = strerrmsg
                     StrRet(0) = "0"
                     FnRecValdn = StrRet
@@ -476,13 +476,13 @@ Public Class BL_AcctPayOuts
                 dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("DPayOutBrID") = StrRet(1)
             End If
             If Trim(prid) <> "" Then
-                retval = objDAL.FnPrdIDchk(acc_datetime, prid)
+                retval = objDAL.FnPrdIDchk(strunqid, prid)
                 If retval <> "-1" Then
                     StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutPrdID")
                     strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
-                    Dim str2 As String
-                    str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
+                    Dim strFnlMsg As String
+                    strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                     StrRet(1) = strerrmsg
                     StrRet(0) = retval
                     FnRecValdn = StrRet
@@ -493,13 +493,13 @@ Public Class BL_AcctPayOuts
                 ' Only own-bank targets are looked up; for other targets the account is kept as
                 ' entered.
                 If dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("IsOwnBank") = "Y" Then
-                    StrRet = objDAL.FnAcctIDchk(acc_datetime, brid, prid, acctid, lnprid, acid)
+                    StrRet = objDAL.FnAcctIDchk(strunqid, brid, prid, acctid, lnprid, acid)
                     If StrRet(0) <> "-1" Then
                         StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutAcctID")
                         strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
-                        Dim str2 As String
-                        str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
+                        Dim strFnlMsg As String
+                        strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                         StrRet(1) = strerrmsg
                         FnRecValdn = StrRet
                         Exit Function
@@ -509,14 +509,14 @@ Public Class BL_AcctPayOuts
                 End If
             End If
             If paytype <> "" Then
-                retval = objDAL.FnPayoutTypeExist(acc_datetime, dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("BrID"), dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PrdID"), dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("AcctID"), _
+                retval = objDAL.FnPayoutTypeExist(strunqid, dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("BrID"), dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("PrdID"), dsOM.Tables("SAM_tAcctPayOuts").Rows(0).Item("AcctID"), _
                                                       paytype)
                 If retval <> "-1" Then
                     StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "SAM_tAcctPayOuts", "PayOutType")
                     strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
-                    Dim str2 As String
-                    str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
+                    Dim strFnlMsg As String
+                    strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                     StrRet(1) = strerrmsg
                     StrRet(0) = "0"
                     FnRecValdn = StrRet
@@ -526,9 +526,9 @@ Public Class BL_AcctPayOuts
             If seqno = "0" Then
                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tAcctPayOuts", "SequenceNo")
                 strerrmsg1 = objthedll.FNReadResource("V002", strlang, "MSG")
-                Dim str2 As String
-                str2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", str2, "")
+                Dim strFnlMsg As String
+                strFnlMsg = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strFnlMsg, "")
                 StrRet(1) = strerrmsg
                 StrRet(0) = "0"
                 FnRecValdn = StrRet
